@@ -29,6 +29,8 @@ Public Class frmCalcOptions
         End If
         ' Allow iterations
         chkAllowIter.Checked = Application.Iteration
+        ' Calculate before save
+        chkCalcBeforeSave.Checked = Application.CalculateBeforeSave
         ' Clear calc logs
         chkClearLog.Checked = bClearLog
 
@@ -113,11 +115,11 @@ Public Class frmCalcOptions
         ' errH0 only covers finding and unprotecting the sheet.
         On Error GoTo errH0
         wsF = Application.ActiveWorkbook.Worksheets("shtBradaLio")
-        wsF.Unprotect("MASTER_PASSWORD_PLACEHOLDER")
+        wsF.Unprotect(strGrandMasterPW)
         ' From here on errors are ignored, so a failed write or re-protect shows no message.
         On Error Resume Next
         wsF.Range("rngVBAalert").Value2 = bVBA_alert
-        wsF.Protect("MASTER_PASSWORD_PLACEHOLDER")
+        wsF.Protect(strGrandMasterPW)
 
         Exit Sub
 errH0:
@@ -131,9 +133,9 @@ errH0:
         ' a missing sheet; bClearLog has already been updated by then.
         On Error GoTo errH
         With CType(Application.ActiveWorkbook.Worksheets("shtBradaLio"), Worksheet)
-            .Unprotect("MASTER_PASSWORD_PLACEHOLDER")
+            .Unprotect(strGrandMasterPW)
             .Range("rngClearLog").Value2 = bClearLog
-            .Protect("MASTER_PASSWORD_PLACEHOLDER")
+            .Protect(strGrandMasterPW)
         End With
         Exit Sub
 errH:

@@ -193,13 +193,13 @@ CatchError:
             ' (20+5-1)/4 gives 6. The FROM branch applied to 6 gives (24+1-5)/2, which is 10, so
             ' the two directions are inverses.
             valTrgt = (((Zero * valSrce) + nReturn) - ValueOther) / CurrentConvFctr
-            ' The other unit's factors are written into the formula as literals rounded to four
-            ' decimals. The workbook factors stay as names, so the formula follows any later edits
-            ' to them, while valTrgt uses every factor at full precision.
-            strFormula = "=((" & Format(Zero, "##0.0000") & " * " & rngSrce & " + " & Format(nReturn, "##0.0000") & ") - " & OtherAlias & ") / " & crntAlias
+            ' The other unit's factors are written into the formula as literals at full precision,
+            ' with a "." decimal point as Excel reads them. The workbook factors stay as names, so
+            ' the formula follows any later edits to them.
+            strFormula = "=((" & Trim(Str(Zero)) & " * " & rngSrce & " + " & Trim(Str(nReturn)) & ") - " & OtherAlias & ") / " & crntAlias
         Else
             valTrgt = ((CurrentConvFctr * valSrce) + ValueOther - nReturn) / Zero
-            strFormula = "=((" & crntAlias & " * " & rngSrce & " + " & OtherAlias & ") - " & Format(nReturn, "##0.0000") & ") / " & Format(Zero, "##0.0000")
+            strFormula = "=((" & crntAlias & " * " & rngSrce & " + " & OtherAlias & ") - " & Trim(Str(nReturn)) & ") / " & Trim(Str(Zero))
         End If
         Me.txtResult.Text = Format(valTrgt, "##0.00")
 

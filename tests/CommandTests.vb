@@ -12,7 +12,7 @@ Public Class CommandTests
     End Sub
 
     <Fact>
-    Public Sub ConvertUoM_TenBarInMPaWorkbook_ShowsOne_WritesFormulaAndUnit()
+    Public Sub ConvertUoM_PsigInMPaWorkbook_ShowsValue_WritesFullFactorFormulaAndUnit()
         Dim wb = Host.BradaLioBook()
         Dim ws = wb.Worksheets("Calc")
         ' CurrentUoMs: category, current unit, factor to SI (kPa), offset; columns 2-4 are named cells.
@@ -21,23 +21,23 @@ Public Class CommandTests
         For Each n In {("uomP", "B21"), ("fctrP", "C21"), ("zeroP", "D21")}
             wb.Names.Add(n.Item1, ws.Range(n.Item2))
         Next
-        ws.Range("F20:H22").Value2 = New Object(,) {{"kPa", 1, 0}, {"bar", 100, 0}, {"MPa", 1000, 0}}
+        ws.Range("F20:H22").Value2 = New Object(,) {{"kPa", 1, 0}, {"psi(g)", 6.894757, 101.325}, {"MPa", 1000, 0}}
         wb.Names.Add("Pressure_conv", ws.Range("F20:H22"))
-        ws.Range("B2").Value2 = 10
+        ws.Range("B2").Value2 = 1000
 
         Dim strResult As String = Nothing
         Dim seen = Host.ClickAnswering("ConvertUoM", New Action(Of Form)(Sub(f)
                 Dim frm = DirectCast(f, frmConvertUoM)
                 frm.lstCategory.SelectedItem = "Pressure"
-                frm.lstUoM.SelectedItem = "bar"
+                frm.lstUoM.SelectedItem = "psi(g)"
                 frm.btnSetSrce.PerformClick()
                 strResult = frm.txtResult.Text
                 frm.btnSetTrgt.PerformClick()
                 If f.DialogResult = DialogResult.None Then f.Close() ' the paste didn't close it
                 End Sub), "B2", "D2")
         Assert.Equal({"Convert Unit of Measure", "Select the source value:", "Select where the result should be placed:"}, seen)
-        Assert.Equal("1.00", strResult) ' 10 bar = 1 MPa
-        Assert.Equal("=((100.0000 * Calc!B2 + 0.0000) - zeroP) / fctrP", ws.Range("D2").Formula)
+        Assert.Equal("7.00", strResult) ' 1000 psi(g) = 6.996 MPa(a)
+        Assert.Equal("=((6.894757 * Calc!B2 + 101.325) - zeroP) / fctrP", ws.Range("D2").Formula)
         Assert.Equal("=uomP", ws.Range("E2").Formula)
 
         ' Workbooks of version 3.1 or older show their own converter.

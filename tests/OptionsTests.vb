@@ -37,6 +37,9 @@ Public Class OptionsTests
         Assert.True(Host.Xl.CalculateBeforeSave)
         Assert.True(bClearLog)
         Assert.Equal(True, wb.Worksheets("shtBradaLio").Range("rngClearLog").Value2)
+        Dim bShown As Boolean
+        Options(0, Sub(o) bShown = o.chkCalcBeforeSave.Checked)
+        Assert.True(bShown)
     End Sub
 
     <Fact>
@@ -45,15 +48,17 @@ Public Class OptionsTests
         Dim master = wb.Worksheets.Add() : master.CodeName = "shtBradaLio_Data"
         Dim calc = wb.Worksheets("Calc")
         Dim caption As String = Nothing, after As Object() = Nothing
+        bClearLog = True
         Dim seen = Options(1, Sub(o)
                                   caption = o.btnProtect.Text
                                   o.btnProtect.PerformClick()
-                                  after = {master.Visible, calc.ProtectContents, calc.Visible}
+                                  Tick(o.chkClearLog)
+                                  after = {master.Visible, calc.ProtectContents, calc.Visible, wb.Worksheets("shtBradaLio").Range("rngClearLog").Value2}
                                   o.btnProtect.PerformClick()
                                   o.btnProtect.PerformClick()
                               End Sub, "wrong", "OK", Host.AdminPW)
         Assert.Equal("Protect sheets...", caption)
-        Assert.Equal({CObj(Excel.XlSheetVisibility.xlSheetVeryHidden), True, Excel.XlSheetVisibility.xlSheetHidden}, after)
+        Assert.Equal({CObj(Excel.XlSheetVisibility.xlSheetVeryHidden), True, Excel.XlSheetVisibility.xlSheetHidden, False}, after)
         Assert.Equal({"Options, Tools & LIcensing", "HINT: the usual", "MASTER password not recognised.", "HINT: the usual"}, seen)
         Assert.False(calc.ProtectContents)
         Assert.Equal(Excel.XlSheetVisibility.xlSheetVisible, calc.Visible)
@@ -97,13 +102,20 @@ Public Class OptionsTests
                                   o.btnLic_Deact.PerformClick()
                                   o.btnLic_Trial.Visible = True
                                   o.btnLic_Trial.PerformClick()
-                              End Sub, "OK", "OK", "ABC-123", "OK")
+                                  LicenseType = eLIC.Pro
+                                  o.btnLic_Act.PerformClick() ' the activation tool runs, then the check again
+                                  Dim t = Diagnostics.Stopwatch.StartNew()
+                                  Do While LicenseType <> eLIC.None AndAlso t.ElapsedMilliseconds < 10000
+                                      System.Windows.Forms.Application.DoEvents() : Threading.Thread.Sleep(20)
+                                  Loop
+                              End Sub, "OK", "OK", "ABC-123", "OK", "OK")
         Assert.Equal("No valid licence detected", status)
         Assert.StartsWith("Licence verification failed.", seen(1))
         Assert.Equal(eLIC.None, LicenseType)
         Assert.Equal("No genuine license active.", seen(2))
         Assert.Equal("Request and then enter an extension code:", seen(3))
         Assert.Equal("Trial extension failed." & vbCrLf & vbCrLf & "The trial extension is not valid.", seen(4))
+        Assert.Equal("No active license detected." & vbCrLf & vbCrLf & "Add-in functions will fail when recalculated.", seen(5))
     End Sub
 
 End Class
