@@ -24,8 +24,8 @@ Friend Class col_UOM
 
     ''' <summary>
     ''' The base units are assigned before GetUoMfromWbk runs, so every workbook gets MPa and kg/s
-    ''' as its base. The workbook's own values come from the named ranges uomP, P_convA, uomF and
-    ''' F_convA.
+    ''' as its base. The workbook's own values come from the named ranges uomP, P_convA, P_convB,
+    ''' uomF, F_convA and F_convB.
     ''' </summary>
     Public Sub New(myWBK As Microsoft.Office.Interop.Excel.Workbook)
         ' Setup
@@ -47,11 +47,11 @@ Friend Class col_UOM
         ' field, and a text factor cell raises a cast error.
         Pressure.Wbk_UoM = GetNmdRng("uomP").Value2
         Pressure.convA = GetNmdRng("P_convA").Value2
-        Pressure.convA = GetNmdRng("P_convA").Value2
+        Pressure.convB = GetNmdRng("P_convB").Value2
 
         Mass_Flow.Wbk_UoM = GetNmdRng("uomF").Value2
         Mass_Flow.convA = GetNmdRng("F_convA").Value2
-        Mass_Flow.convA = GetNmdRng("F_convA").Value2
+        Mass_Flow.convB = GetNmdRng("F_convB").Value2
 
     End Sub
 

@@ -311,8 +311,9 @@ errH:
                 Dim fnx_Name As String = .FullName
                 ' Finds the extension dot by searching from five characters before the end. For
                 ' C:\Models\Plan.xlsm (length 19) the search starts at 14, finds "." at 15, and
-                ' the new name is C:\Models\Plan_Stripped.xlsx.
-                Dim dotPos As Integer = InStr(Len(fnx_Name) - 5, fnx_Name, ".")
+                ' the new name is C:\Models\Plan_Stripped.xlsx. A workbook never saved, e.g. Book1,
+                ' has no extension; the search then starts at 1 and finds the "." added at the end.
+                Dim dotPos As Integer = InStr(Math.Max(1, Len(fnx_Name) - 5), fnx_Name & ".", ".")
                 fnx_Name = Strings.Left(fnx_Name, dotPos - 1) & "_Stripped.xlsx"
                 ' SAVE AS XLSX
                 On Error GoTo errSave
@@ -375,11 +376,13 @@ errH:
 
             End With
         End If
+        Me.Close()
+        Exit Sub
         ' Save as errors
 errSave:
         ' Saving a workbook under a new format is interrupted,
         '    likely due to a forbidden character or an invalid file name.
-
+        MsgBox(Err.Description, vbExclamation, "Strip workbook")
 
         Me.Close()
 

@@ -75,7 +75,7 @@ Public Class frmConvertUoM
         If IsNothing(rng) Then ' User cancels the input box
             Exit Sub
         End If
-        On Error GoTo 0
+        On Error GoTo CatchError
 
         If rng Is Nothing Then
             ' Extremely unlikely
@@ -89,8 +89,9 @@ Public Class frmConvertUoM
                     valSrce = CDbl(.Value2)
                     Me.txtOriginal.Text = Format(valSrce, "##0.00")
                     ' The source is kept as sheet-qualified relative A1 text so that it can be
-                    ' placed directly into the formula text built by ConvertValue.
-                    rngSrce = CStr(.Parent.Name & "!" & .Address(False, False, XlReferenceStyle.xlA1))
+                    ' placed directly into the formula text built by ConvertValue. The sheet name
+                    ' is quoted, so names with spaces or punctuation stay valid.
+                    rngSrce = CStr("'" & Replace(.Parent.Name, "'", "''") & "'!" & .Address(False, False, XlReferenceStyle.xlA1))
                     Me.txtResult.Text = ""
                 Else
                     rngTrgt = rng
@@ -102,6 +103,11 @@ Public Class frmConvertUoM
                 MsgBox("Please, select only one cell.", MsgBoxStyle.Exclamation, "BradaLio UoM")
             End If
         End With
+        Exit Sub
+
+CatchError:
+        ' E.g. a source cell holding text, which CDbl cannot convert.
+        MsgBox(Err.Description, MsgBoxStyle.Exclamation, "BradaLio UoM")
 
     End Sub
 

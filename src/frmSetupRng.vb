@@ -80,7 +80,8 @@ Public Class frmSetupRng
         ' into Nothing.
         rngTopLeft = TryCast(Application.InputBox("Select top-left of range:", Type:=8,
                                            Default:=Application.ActiveCell.Address(, , Excel.XlReferenceStyle.xlA1)), Excel.Range)
-        If IsNothing(rngTopLeft) Then Exit Sub
+        ' A cancelled prompt also drops the area picked before, so Set up cannot use it.
+        If IsNothing(rngTopLeft) Then rngFULL = Nothing : SetDefltMsg() : Exit Sub
         UpdateFULLrange()
         ' If CountA fails, rngFULL is cleared, so Set up is blocked until a range is picked again.
         On Error GoTo NotEmpty
@@ -184,15 +185,15 @@ NotEmpty:
         ' A non-empty area only raised a warning earlier; here its contents and formats are wiped
         ' before the macro runs.
         rngFULL.Clear()
-        ' If the macro raises an error, control jumps to the end of the sub, so the dialog stays
-        ' open and shows no message.
+        ' If the macro raises an error, its message is shown and the dialog stays open.
         On Error GoTo errCreate
 
         Application.Run("'" & strWbName & "'!Create_UnitOp", UnitOpType, rngTopLeft,
                           bVertLayout, bShowHeadings, bShowHelp, bCondFrmt)
         Me.Close()
+        Exit Sub
 errCreate:
-
+        MsgBox(Err.Description, vbExclamation, "BradaLio Warning")
     End Sub
 
 End Class

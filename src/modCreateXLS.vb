@@ -171,6 +171,8 @@ Module modCreateXLS
             End With
             wsINTRO = Nothing
         Catch ex As Exception
+            ' The settings sheet is not left visible after a failed paste.
+            If wsINTRO IsNot Nothing Then wsINTRO.Visible = XlSheetVisibility.xlSheetVeryHidden
         End Try
 
         'Final tidy-up

@@ -288,9 +288,9 @@ Public Module modMenuCalls
 
         rng = Application.ActiveCell.Offset(nRow, 1)
 
-        ' Address(False, False) gives a relative address such as "C5". That is correct here
-        ' because the rule is applied to that single cell only.
-        strFormula = "=NOT(ISFORMULA(" & rng.Address(False, False) & "))"
+        ' Address() gives an absolute address such as "$C$5". A relative one would be read from
+        ' the active cell, not from this cell, and the rule would test a shifted cell.
+        strFormula = "=NOT(ISFORMULA(" & rng.Address() & "))"
 
         rng.FormatConditions.Add(Type:=Excel.XlFormatConditionType.xlExpression, Formula1:=strFormula)
         ' The newly added rule is the last in the collection, so its index equals Count; earlier
@@ -1121,23 +1121,28 @@ Public Module modMenuCalls
         bAddModFilter = True
         ' The name comparison ignores case, so an existing module named ModFilterVal also counts
         ' and no second copy is added. Reading VBProject requires Excel's trust setting for access
-        ' to the VBA project object model.
-        For Each objVBC As VBIDE.VBComponent In wkbk.VBProject.VBComponents
-            If objVBC.Name.Equals("modFilterVal", StringComparison.OrdinalIgnoreCase) Then
-                bAddModFilter = False
-                Exit For
+        ' to the VBA project object model; without it the user is told, and the trend sheet is
+        ' still added.
+        Try
+            For Each objVBC As VBIDE.VBComponent In wkbk.VBProject.VBComponents
+                If objVBC.Name.Equals("modFilterVal", StringComparison.OrdinalIgnoreCase) Then
+                    bAddModFilter = False
+                    Exit For
+                End If
+            Next
+            If bAddModFilter Then
+
+                Dim vbmNew As VBIDE.VBComponent = wkbk.VBProject.VBComponents.Add(VBIDE.vbext_ComponentType.vbext_ct_StdModule)
+                vbmNew.Name = "modFilterVal"
+                ' The module's whole source comes from the add-in's FilterVal_Txt resource and is
+                ' inserted with a single AddFromString call.
+                Dim strFilterVal As String = My.Resources.FilterVal_Txt
+                vbmNew.CodeModule.AddFromString(strFilterVal)
+
             End If
-        Next
-        If bAddModFilter Then
-
-            Dim vbmNew As VBIDE.VBComponent = wkbk.VBProject.VBComponents.Add(VBIDE.vbext_ComponentType.vbext_ct_StdModule)
-            vbmNew.Name = "modFilterVal"
-            ' The module's whole source comes from the add-in's FilterVal_Txt resource and is
-            ' inserted with a single AddFromString call.
-            Dim strFilterVal As String = My.Resources.FilterVal_Txt
-            vbmNew.CodeModule.AddFromString(strFilterVal)
-
-        End If
+        Catch ex As Exception
+            MsgBox("The VBA module modFilterVal could not be added:" & vbCrLf & ex.Message, vbExclamation, "Add Trend table")
+        End Try
 
         'Add template sheet
         '------------------

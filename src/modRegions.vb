@@ -285,7 +285,7 @@ Module modRegions
                 reg = 2
             ElseIf (P > 10) Then
                 reg = 0
-            ElseIf (v <= v5_pT(P, 2073.15)) Then
+            ElseIf (v <= v5_pT(P, 2273.15)) Then
                 reg = 5
             End If
             Region_prho = reg

@@ -147,8 +147,8 @@ ModErr:
                                         CompX() As Object,
                                         bLower As Boolean) As Double
         ' Heat value per unit mass: each component's mass (x times MW) times its per-mass heating
-        ' value, summed, divided by the mixture MW and scaled by 1000. Errors return +Infinity
-        ' rather than -1. Example for pure CH4, lower value: 1*16*50.009 = 800.144, divided by 16
+        ' value, summed, divided by the mixture MW and scaled by 1000. A composition that
+        ' GasFuel_MW_int rejects returns -1, other errors +Infinity. Example for pure CH4, lower value: 1*16*50.009 = 800.144, divided by 16
         ' and multiplied by 1000 gives 50009.
         On Error GoTo ModErr
 
@@ -158,21 +158,26 @@ ModErr:
         ' The mixture MW is the divisor below. This call also validates and logs the composition
         ' first.
         Dim MW As Double = GasFuel_MW_int(FuelName, CompX)
+        If MW < 0 Then Return -1
+        Dim MoleSum As Double = 0
         Dim i As System.Int32
 
         If bLower Then
             For i = 0 To NrComps
                 If CompX(i).GetType() = ExcelEmpty.Value.GetType() Then CompX(i) = 0
                 HV += CompX(i) * FuelProps(i, 0) * FuelProps(i, 1)
+                MoleSum += CompX(i)
             Next
         Else
             For i = 0 To NrComps
                 If CompX(i).GetType() = ExcelEmpty.Value.GetType() Then CompX(i) = 0
                 HV += CompX(i) * FuelProps(i, 0) * FuelProps(i, 2)
+                MoleSum += CompX(i)
             Next
         End If
 
-        HV = HV / MW * 1000
+        ' MW is renormalised by the mole sum, so the heat is as well.
+        HV = HV / MoleSum / MW * 1000
         AddSqnceLog("GasFuel_HeatVal OK.", FuelName)
         Return HV
 
@@ -228,6 +233,7 @@ ModErr:
         On Error GoTo ModErr
 
         Dim MW_Fuel As Double = GasFuel_MW_int(FuelName, CompX)
+        If MW_Fuel < 0 Then Return FlueComp
         Dim StoichO2 As Double = 0
         Dim StoichCO2 As Double = 0
         Dim i As System.Int32
@@ -356,6 +362,8 @@ ModErr:
 
         'H content
         Dim SG As Double = SG_fromAPI_int(API)
+        ' An API outside the range SG_fromAPI_int accepts leaves the -1 rows.
+        If SG < 0 Then Return FlueComp
         ' Hydrogen weight fraction from SG and WK. Carbon is taken by difference, so the fuel is
         ' treated as carbon, hydrogen and sulfur only. Example: API 30 gives SG 0.8762, and with
         ' WK 11.8 the hydrogen fraction is (14 - 0.523 - 0.406)/100 = 0.1307.
@@ -503,6 +511,8 @@ ModErr:
         Dim StoichO2 As Double = StoichH2O / 2 + StoichCO2 + StoichSO2
 
         Dim ExcessO2 As Double = GetExcessO2(Stk_O2_frac, StoichO2, StoichCO2, StoichSO2)
+        ' Stack O2 above about 0.21 cannot be reached; the -1 rows are returned.
+        If ExcessO2 < 0 Then Return FlueComp
         Dim TotalO2 As Double = StoichO2 + ExcessO2
         Dim N2 As Double = TotalO2 * N2ratio
         Dim TotalAir As Double = TotalO2 + N2

@@ -277,9 +277,9 @@ Public Module modUDF_Psychrom
         Dim pvap As Double = HR_Pvap_int(Pvap_sat_int(Twb), P)
         Dim Denominator As Double
         Dim numerator As Double
-        ' Coefficients switch on whether the dry bulb is at or below 0 °C; Denominator first holds
-        ' the factor used in the numerator, then is reassigned to the real divisor.
-        If T <= 0 Then
+        ' Coefficients switch on whether the wet bulb is at or below 0 °C, i.e. on ice; Denominator
+        ' first holds the factor used in the numerator, then is reassigned to the real divisor.
+        If Twb <= 0 Then
             Denominator = (2830 - 0.24 * Twb)
             numerator = (Denominator * pvap - (1.006 * (T - Twb)))
             Denominator = (2830 + 1.86 * T - 2.1 * Twb)
@@ -535,7 +535,8 @@ Public Module modUDF_Psychrom
 
         If g_bNoLicence Then Return -1
 
-        Dim HR As Double = (P / Rho / 287.042 / T - 1) / 1.607858
+        ' Rho_moistAir_int solved for HR: with k = Rho·287.042·T/P, k·(1 + 1.607858·HR) = 1 + HR.
+        Dim HR As Double = (1 - Rho * 287.042 * T / P) / (Rho * 287.042 * T / P * 1.607858 - 1)
 
         ' A density above the dry-air value P/(287.042·T) makes HR negative and returns -1.
         If HR < 0 Then

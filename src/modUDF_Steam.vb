@@ -154,6 +154,8 @@ Public Module modUDF_Steam
 
         ' Runtime errors in the property calls jump to L1, which clears the error and returns -1.
         On Error GoTo L1
+        ' A negative quality is rejected like a failed property call.
+        If X < 0 Then GoTo L1
 
         Dim Hliq As Double = 0
         Dim Hvap As Double = 0
@@ -195,6 +197,8 @@ L1:
         If g_bNoLicence Then Return -1
 
         On Error GoTo L1
+        ' A negative quality is rejected like a failed property call.
+        If X < 0 Then GoTo L1
 
         Dim Hliq As Double = 0
         Dim Hvap As Double = 0

@@ -402,6 +402,10 @@ L1:
             ' = 10, Delta_H_ent = 300 give 1500/10/300 = 0.5, and the second Hout_isentr call then
             ' gives the outlet at that efficiency.
             Effic = W_out / F_in / Delta_H_ent
+            If Effic > 1 Then
+                AddErrorLog("Infeasible efficiency calculated.", Name)
+                Return aOut_int
+            End If
             H_out = Hout_isentr(P_in, H_in, P_out, Effic, Delta_H_ent, True)
         Else
             Effic = 0 'No error, just no flow anyway
@@ -853,9 +857,9 @@ L0:
             H_prht = HPT_int(P_hdr, T_spec)
             T_prht = T_spec
             ' With T_spec the enthalpy is fixed by pressure and temperature, and Q_prht is what
-            ' remains of the full Q_in, before losses, after F_in is brought to it; it is negative
-            ' when Q_in falls short.
-            Q_prht = Q_in - H_prht * F_in
+            ' remains of the net heat Q_gen, after losses, once F_in is brought to it; it is negative
+            ' when Q_gen falls short.
+            Q_prht = Q_gen - H_prht * F_in
         ElseIf F_in > 0 Then
             ' Without T_spec the enthalpy is net heat per unit flow. Example: Q_in = 300000,
             ' Q_loss = 20000, F_in = 100 give H_prht = 2800.

@@ -132,6 +132,8 @@ Module modUoMs
     Private Sub RUN_Update_UoMs()
         ' The workbook name is wrapped in single quotes so that names containing spaces still
         ' resolve in Application.Run.
+        ' Before the first refresh no name is held yet, so the macro of the active workbook runs.
+        If String.IsNullOrEmpty(MyWB) Then MyWB = Application.ActiveWorkbook.Name
         Application.Run("'" & MyWB & "'!Update_UoMs")
     End Sub
 

@@ -13,9 +13,9 @@ Public Module modUtilities
 #Region "F9 key pressed"
     <ExcelFunction(IsHidden:=True)>
     Function HandleF9_int() As Integer
-        ' bClearLog is set in DO_on_WorkbookOpen. This line runs before the error handler is set.
-        If bClearLog Then myCalcLog.ClearLogs()
+        ' bClearLog is set in DO_on_WorkbookOpen. An error while clearing goes to L0.
         On Error GoTo L0
+        If bClearLog Then myCalcLog.ClearLogs()
 
         Return 1
 
@@ -57,6 +57,8 @@ L0:     ' the initialization sheet "shtBradaLio" does not exist
         Return
 
 L0:     ' the initialization sheet "shtBradaLio" does not exist
+        ' The flags go back to their defaults, not those of a workbook opened before.
+        bClearLog = True : bVBA_alert = True
         MsgBox("This workbook does not have the required BradaLio configuration.", MsgBoxStyle.Exclamation, "Workbook open")
 
     End Sub

@@ -95,6 +95,8 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property UserName As String = Environment.UserName
         ''' <summary>How many full recalculations were asked for (there is no formula engine).</summary>
         Public Property CalculateFullCount As Integer
+        ''' <summary>The trust setting for access to the VBA project object model; without it VBProject throws.</summary>
+        Public Property AccessVBOM As Boolean = True
         Friend CopiedRange As Range
         Private _active As Workbook
 
@@ -320,7 +322,13 @@ Namespace Microsoft.Office.Interop.Excel
         Private _fullName As String
         Public ReadOnly Property Worksheets As Sheets
         Public ReadOnly Property Names As New Names(Me)
-        Public ReadOnly Property VBProject As New Vbe.Interop.VBProject
+        Private ReadOnly _vbProject As New Vbe.Interop.VBProject
+        Public ReadOnly Property VBProject As Vbe.Interop.VBProject
+            Get
+                If Not App.AccessVBOM Then Throw New Global.System.Runtime.InteropServices.COMException("Access to the VBA project is not trusted.")
+                Return _vbProject
+            End Get
+        End Property
         Public Property AutoSaveOn As Boolean
         Public Property ActiveSheet As Worksheet
         ''' <summary>The workbook's VBA macros, registered by whoever builds the workbook.</summary>
@@ -367,7 +375,7 @@ Namespace Microsoft.Office.Interop.Excel
                           Optional AddToMru As Object = Nothing)
             FullName = CStr(Filename) : Name = IO.Path.GetFileName(CStr(Filename))
             If FileFormat IsNot Nothing AndAlso CInt(FileFormat) = XlFileFormat.xlOpenXMLWorkbook Then
-                Macros.Clear() : VBProject.VBComponents.Clear()
+                Macros.Clear() : _vbProject.VBComponents.Clear()
             End If
         End Sub
         ''' <summary>Runs the workbook's Auto_Open macro when it has one.</summary>

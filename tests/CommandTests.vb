@@ -15,6 +15,7 @@ Public Class CommandTests
     Public Sub ConvertUoM_PsigInMPaWorkbook_ShowsValue_WritesFullFactorFormulaAndUnit()
         Dim wb = Host.BradaLioBook()
         Dim ws = wb.Worksheets("Calc")
+        ws.Name = "Unit Calc"
         ' CurrentUoMs: category, current unit, factor to SI (kPa), offset; columns 2-4 are named cells.
         ws.Range("A20:D21").Value2 = New Object(,) {{"Temperature", "C", 1, 273.15}, {"Pressure", "MPa", 1000, 0}}
         wb.Names.Add("CurrentUoMs", ws.Range("A20:D21"))
@@ -23,21 +24,24 @@ Public Class CommandTests
         Next
         ws.Range("F20:H22").Value2 = New Object(,) {{"kPa", 1, 0}, {"psi(g)", 6.894757, 101.325}, {"MPa", 1000, 0}}
         wb.Names.Add("Pressure_conv", ws.Range("F20:H22"))
-        ws.Range("B2").Value2 = 1000
+        ws.Range("B2").Value2 = 1000 : ws.Range("B3").Value2 = "n/a"
 
-        Dim strResult As String = Nothing
+        Dim strResult As String = Nothing, frm As frmConvertUoM = Nothing
         Dim seen = Host.ClickAnswering("ConvertUoM", New Action(Of Form)(Sub(f)
-                Dim frm = DirectCast(f, frmConvertUoM)
+                frm = DirectCast(f, frmConvertUoM)
                 frm.lstCategory.SelectedItem = "Pressure"
                 frm.lstUoM.SelectedItem = "psi(g)"
+                frm.btnSetSrce.PerformClick() ' text is reported
                 frm.btnSetSrce.PerformClick()
                 strResult = frm.txtResult.Text
                 frm.btnSetTrgt.PerformClick()
                 If f.DialogResult = DialogResult.None Then f.Close() ' the paste didn't close it
-                End Sub), "B2", "D2")
-        Assert.Equal({"Convert Unit of Measure", "Select the source value:", "Select where the result should be placed:"}, seen)
+                End Sub), "B3", "OK", "B2", "D2")
+        frm.Dispose() ' now, with what it owns, not by Mono's finalizers at unload
+        Assert.Equal({"Convert Unit of Measure", "Select the source value:", "Conversion from string ""n/a"" to type 'Double' is not valid.",
+                     "Select the source value:", "Select where the result should be placed:"}, seen)
         Assert.Equal("7.00", strResult) ' 1000 psi(g) = 6.996 MPa(a)
-        Assert.Equal("=((6.894757 * Calc!B2 + 101.325) - zeroP) / fctrP", ws.Range("D2").Formula)
+        Assert.Equal("=((6.894757 * 'Unit Calc'!B2 + 101.325) - zeroP) / fctrP", ws.Range("D2").Formula)
         Assert.Equal("=uomP", ws.Range("E2").Formula)
 
         ' Workbooks of version 3.1 or older show their own converter.
@@ -72,9 +76,18 @@ Public Class CommandTests
         Assert.Equal(nSheets + 1, wb.Worksheets.Count)
         Assert.Single(wb.VBProject.VBComponents)
 
+        ' Without trusted access to the VBA project the user is told, and the trend sheet is still added.
+        Host.Xl.AccessVBOM = False
+        Try
+            Assert.StartsWith("The VBA module modFilterVal could not be added:", Host.ClickAnswering("AddTrendTable", "OK").Single())
+        Finally
+            Host.Xl.AccessVBOM = True
+        End Try
+        Assert.Equal(nSheets + 2, wb.Worksheets.Count)
+
         Host.Licence(eLIC.Pro, bTrial:=True)
         Assert.Equal({"This functionality is not available in TRIAL mode."}, Host.ClickAnswering("AddTrendTable"))
-        Assert.Equal(nSheets + 1, wb.Worksheets.Count)
+        Assert.Equal(nSheets + 2, wb.Worksheets.Count)
     End Sub
 
     <Fact>

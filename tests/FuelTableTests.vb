@@ -26,7 +26,7 @@ Public Class FuelTableTests
         ' Input cells (fuel name, fractions, heater data) turn blue while they hold no formula.
         For Each a In {"C5", "C26", "C33"}
             Dim fc = ws.Range(a).FormatConditions(1)
-            Assert.Equal("=NOT(ISFORMULA(" & a & "))", fc.Formula1)
+            Assert.Equal("=NOT(ISFORMULA($" & a(0) & "$" & a.Substring(1) & "))", fc.Formula1)
             Assert.Equal(CLng(RGB(0, 0, 255)), CLng(fc.Font.Color))
         Next
         Assert.Equal(0, ws.Range("C28").FormatConditions.Count)
@@ -41,7 +41,7 @@ Public Class FuelTableTests
         Dim ws = Host.BradaLioBook(eLIC.Full).Worksheets("Calc")
         Host.ClickAnswering("AddLiqFuelTable", "B5")
         Assert.Equal({"WatsonK", "API", "S [kg/kg]", "LHV"}, {"B6", "B7", "B8", "B9"}.Select(Function(a) ws.Range(a).Value2))
-        Assert.Equal("=NOT(ISFORMULA(C6))", ws.Range("C6").FormatConditions(1).Formula1)
+        Assert.Equal("=NOT(ISFORMULA($C$6))", ws.Range("C6").FormatConditions(1).Formula1)
         Assert.Equal({"=LiqFuel_LHV(R[-4]C[0], R[-3]C[0], R[-2]C[0], R[-1]C[0])", "=LiqFuel_SpecAir(R[-2]C[0], R6C3, R7C3, R8C3, R[-1]C[0])",
                       "=FiringEffic(R[-14]C[0],R9C3,R[-12]C[0],R[-9]C[0],R[-6]C[0],R[-5]C[0],R[-4]C[0],R[-3]C[0],R[-2]C[0],R[-11]C[0],R[-13]C[0])"},
                      {"C9", "C16", "C25"}.Select(Function(a) R1C1(ws, a)))

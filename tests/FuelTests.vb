@@ -45,9 +45,12 @@ Public Class FuelTests
         myCalcLog.ClearLogs()
         Assert.Equal(-1.0, R("GasFuel_MW_int", "Fuel1", CH4(1.2)))
         Assert.Equal(-1.0, R("GasFuel_MW_int", "Fuel1", CH4(0.99)))
+        ' The rejected composition gives no heat value or exhaust.
+        Assert.Equal(-1.0, R("GasFuel_HeatVal_int", "Fuel1", CH4(0.99), True))
+        Assert.Equal({-1.0, -1, -1, -1, -1, -1}, DirectCast(R("GasFuel_SpecExhst_int", "Fuel1", CH4(0.99), 0.03), Double(,)).Cast(Of Double)())
         bShowLog = False
         Dim errs = myCalcLog.dgvMesgs.Rows.Cast(Of DataGridViewRow)().Where(Function(x) x.Cells(1).Style.BackColor = Drawing.Color.Red)
-        Assert.Equal({"Fuel1 Invalid fraction for CH4.", "Fuel1 Sum fuel fractions <> 1."}, errs.Select(Function(x) x.Cells(0).Value & " " & x.Cells(1).Value))
+        Assert.Equal({"Fuel1 Invalid fraction for CH4.", "Fuel1 Sum fuel fractions <> 1.", "Fuel1 Sum fuel fractions <> 1.", "Fuel1 Sum fuel fractions <> 1."}, errs.Select(Function(x) x.Cells(0).Value & " " & x.Cells(1).Value))
     End Sub
 
 End Class

@@ -90,6 +90,11 @@ Public Class OptionsTests
         Assert.Equal(2.0, cell.Value2)
         Assert.Equal("2", cell.Formula)
         Assert.Empty(wb.Macros)
+        ' A workbook never saved has no extension.
+        wb = Host.NewBook()
+        Dim strName As String = wb.Name
+        Options(1, Sub(o) o.btnStripWB.PerformClick(), "Yes", "No", "OK")
+        Assert.Equal(strName & "_Stripped.xlsx", wb.Name)
     End Sub
 
     <Fact>

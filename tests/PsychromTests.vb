@@ -27,6 +27,7 @@ Public Class PsychromTests
         Assert.Equal(tdew, F("Tdew_Twb_int", twb - 273.15, 25, P), 0.01)
         Assert.Equal(twb, F("Twb_HR_int", hr, 25, P), 0.001)
         Assert.Equal(twb, F("Twb_Tdew_int", tdew - 273.15, 25, P), 0.03)
+        Assert.Equal(0.01, F("HR_Rho_int", F("Rho_moistAir_int", 0.01, 298.15, P), 298.15, P), 0.0000001)
     End Sub
 
     <Fact>
@@ -39,6 +40,9 @@ Public Class PsychromTests
         ' 50 % RH at -10 °C: W = 0.621945 × 129.95 / (101325 - 129.95).
         Assert.Equal(0.00079868, F("HR_RH_int", 0.5, -10, 101325), 0.0000002)
         Assert.Equal(0.5, F("RH_HR_int", 0.00079868, -10, 101325), 0.0002)
+        ' Wet bulb -2 °C under a dry bulb of 1 °C takes ASHRAE's form over ice.
+        Dim pws = F("Pvap_sat_int", -2), ws = 0.621945 * pws / (101325 - pws)
+        Assert.Equal(((2830 + 0.24 * 2) * ws - 1.006 * 3) / (2830 + 1.86 + 2.1 * 2), F("HR_Twb_int", -2, 1, 101325), 0.0000001)
     End Sub
 
 End Class

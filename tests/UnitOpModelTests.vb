@@ -19,10 +19,14 @@ Public Class UnitOpModelTests
         calc.Range("F2").Value2 = "beside"
         Dim seen = Host.ClickAnswering("AddTurbine_W1", "B2", "OK", New Action(Of Form)(Sub(f)
                                                                                           Dim s = DirectCast(f, frmSetupRng)
+                                                                                          s.btnGetRng.PerformClick() ' cancelled: B2 no longer counts
+                                                                                          s.cmdSetUp.PerformClick()
+                                                                                          s.btnGetRng.PerformClick()
                                                                                           GetType(CheckBox).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.chkShowHelp, {EventArgs.Empty})
                                                                                           s.cmdSetUp.PerformClick()
-                                                                                      End Sub))
-        Assert.Equal({"Select top-left of range:", "Required area not empty.", "Create Turbine_W1"}, seen)
+                                                                                      End Sub), Nothing, "OK", "B2", "OK")
+        Assert.Equal({"Select top-left of range:", "Required area not empty.", "Create Turbine_W1", "Select top-left of range:", "Select a valid range.",
+                     "Select top-left of range:", "Required area not empty."}, seen)
         ' Vertical with help: 4 columns, 5 + 1 + 4 rows, so B2:E11.
         Assert.Equal(0.0, Host.Xl.WorksheetFunction.CountA(calc.Range("B2:E11")))
         Assert.Equal("beside", calc.Range("F2").Value2)

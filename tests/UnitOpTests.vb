@@ -71,6 +71,9 @@ Public Class UnitOpTests
         Dim o = Res("Header_int", "H", 1.0, 100.0, 300000.0, 90.0, 20000.0, 0.0)
         Assert.Equal({10, 2800, 0, 0}, {o(0), o(1), o(3), o(4)})
         Assert.Equal(2800, CDbl(Host.Xl.Run("HPT_int", 1.0, o(2))), 0.01)
+        ' Held at 300 °C: the net 280000 less what brings the inlet to h(1 MPa, 300 °C).
+        o = Res("Header_int", "H", 1.0, 100.0, 300000.0, 90.0, 20000.0, 573.15)
+        Assert.Equal(280000 - 100 * o(1), o(4), 0.001)
         Eq({-1, -1, -1, -1}, "Boiler_int", "B", 90.0, 4.0, 673.15, 500.0, 0.6, 0.8, 2800.0, 1000.0)
         Eq({-1, -1, -1}, "WHB_int", "W", -1.0, 4.0, 673.15, 500.0, 0.1, 2800.0, 1000.0)
         Eq({-1}, "FQPH_int", "U", 1000.0, 1.0, 0.0, 700.0)

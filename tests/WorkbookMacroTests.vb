@@ -60,6 +60,10 @@ Public Class WorkbookMacroTests
                 wb.Names.Add(item.Item1, ws.Range("A" & r)) : r += 1
             Next
         Next
+        ' Before any refresh, a conversion runs the active workbook's Update_UoMs, which refreshes.
+        wb.Macros("Update_UoMs") = Function(a) Host.Xl.Run("Refresh_UoMs")
+        PconvA = 0 : GetType(modUoMs).GetField("MyWB", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Assert.Equal({"Units"}, Dialogs.Run(Sub() Assert.Equal(1.0, toSI_P(10), 12), "OK"))
         Assert.Equal({"Units"}, Run("Refresh_UoMs", "OK"))
         Assert.Equal(1.0, toSI_P(10), 12)
         Assert.Equal(373.15, toSI_T(100), 12)
@@ -72,16 +76,20 @@ Public Class WorkbookMacroTests
         Dim n As Integer = Host.UI.InvalidateCount
         Host.Xl.Workbooks.Add()
         Assert.True(Host.UI.InvalidateCount > n)
-        ' uomP and P_convA are read; uomF holds a constant, not a range.
-        Host.Xl.Workbooks.Loader = Sub(wb)
-                                       wb.Names.Add("uomP", wb.Worksheets(1).Range("A1"))
-                                       wb.Names.Add("P_convA", wb.Worksheets(1).Range("A2"))
-                                       wb.Names.Add("uomF", "=0.5")
-                                   End Sub
+        ' Unit, factor A and factor B of pressure and of flow are read; the one named holds a
+        ' constant, not a range.
+        Dim names = {"uomP", "P_convA", "P_convB", "uomF", "F_convA", "F_convB"}
         Try
-            ' One message per hooked handler (each AutoOpen hooks one).
-            Dim seen = Dialogs.Run(Sub() Host.Xl.Workbooks.Open("Units.xlsm"), "OK", "OK")
-            Assert.Equal({"Named range not found: uomF"}, seen.Distinct())
+            For Each strBad In {"P_convB", "uomF", "F_convB"}
+                Host.Xl.Workbooks.Loader = Sub(wb)
+                                               For i = 0 To names.Length - 1
+                                                   If names(i) = strBad Then wb.Names.Add(names(i), "=0.5") Else wb.Names.Add(names(i), wb.Worksheets(1).Range("A" & i + 1))
+                                               Next
+                                           End Sub
+                ' One message per hooked handler (each AutoOpen hooks one).
+                Dim seen = Dialogs.Run(Sub() Host.Xl.Workbooks.Open("Units.xlsm"), "OK", "OK")
+                Assert.Equal({"Named range not found: " & strBad}, seen.Distinct())
+            Next
         Finally
             Host.Xl.Workbooks.Loader = Nothing
         End Try
