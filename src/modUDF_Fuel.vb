@@ -148,8 +148,8 @@ ModErr:
                                         bLower As Boolean) As Double
         ' Heat value per unit mass: each component's mass (x times MW) times its per-mass heating
         ' value, summed, divided by the mixture MW and scaled by 1000. A composition that
-        ' GasFuel_MW_int rejects returns -1, other errors +Infinity. Example for pure CH4, lower value: 1*16*50.009 = 800.144, divided by 16
-        ' and multiplied by 1000 gives 50009.
+        ' GasFuel_MW_int rejects returns -1, other errors +Infinity. Example for pure CH4, lower
+        ' value: 1*16*50.009 = 800.144, divided by 16 and multiplied by 1000 gives 50009.
         On Error GoTo ModErr
 
         If g_bNoLicence Then Return -1

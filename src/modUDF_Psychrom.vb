@@ -536,7 +536,8 @@ Public Module modUDF_Psychrom
         If g_bNoLicence Then Return -1
 
         ' Rho_moistAir_int solved for HR: with k = Rho·287.042·T/P, k·(1 + 1.607858·HR) = 1 + HR.
-        Dim HR As Double = (1 - Rho * 287.042 * T / P) / (Rho * 287.042 * T / P * 1.607858 - 1)
+        Dim k As Double = Rho * 287.042 * T / P
+        Dim HR As Double = (1 - k) / (k * 1.607858 - 1)
 
         ' A density above the dry-air value P/(287.042·T) makes HR negative and returns -1.
         If HR < 0 Then
