@@ -404,7 +404,7 @@ Public Module modMenuCalls
         ' S weight fractions at 2 to 4.
         If FuelType = modGlobals.enumFuel.Gas Then
 
-            nComps = 19
+            nComps = modUDF_Fuel.NrComps
 
             'Add Components Table
             rngMaster.Offset(nI, 0).Value2 = "Component"
@@ -672,7 +672,7 @@ Public Module modMenuCalls
         ' H, S). With rngMaster at B5, strRange is "R7C3:R26C3, ". All three are built for every
         ' fuel, but each formula uses only the one matching its fuel.
         Dim strRange As String = "R" & Trim(Str(rngMaster.Row + 2)) & strName & ":" &
-                               "R" & Trim(Str(rngMaster.Row + 19 + 2)) & strName & ", "
+                               "R" & Trim(Str(rngMaster.Row + modUDF_Fuel.NrComps + 2)) & strName & ", "
 
         Dim strComma As String = "R" & Trim(Str(rngMaster.Row + 1)) & strName & ", " &
                 "R" & Trim(Str(rngMaster.Row + 2)) & strName & ", " &
@@ -725,7 +725,7 @@ Public Module modMenuCalls
         nI += 1
         ' Five flue-gas rows take their labels from FlueComps(0) to FlueComps(4); their values
         ' come from the single array formula written below.
-        For nRow = 0 To 4
+        For nRow = 0 To modUDF_Fuel.NrFlueComps
             With rngMaster.Offset(nI + nRow, 0)
                 .Value2 = modUDF_Fuel.FlueComps(nRow)
                 .Interior.Color = vbLiteGrey

@@ -11,16 +11,16 @@ Module modRegions
         Dim Psat, hpmgs As Double
         ' Region 5 is reached only below 10 MPa. T of exactly 1073.15 falls to the next branch,
         ' and T of exactly 273.15 returns 0.
-        If (T > 1073.15) And (T < 2273.15) And (P > 0.000611657) And (P < 10) Then ' 1b/5
+        If (T > 1073.15) And (T < 2273.15) And (P > gc_Pmin) And (P < 10) Then ' 1b/5
             reg = 5
-        ElseIf (T <= 1073.15) And (T > 273.15) And (P <= 100) And (P > 0.000611657) Then ' 1a,1b/2
+        ElseIf (T <= 1073.15) And (T > gc_TzeroC) And (P <= gc_Pmax) And (P > gc_Pmin) Then ' 1a,1b/2
             ' Above 623.15 K the B23 pressure separates region 2 from region 3. For example, T =
             ' 700 gives B23p_T of about 30.48, so P = 25 is region 2 and P = 40 is region 3.
             If (T > 623.15) Then ' 1a or 3 or 2
                 Psat = B23p_T(T)
                 If (P > Psat) Then ' 1a or 3
                     reg = 3
-                    If (T < 647.096) Then '1a or 4 or 3
+                    If (T < gc_Tcrit) Then '1a or 4 or 3
                         hpmgs = p4_T(T) 'vapor pressure
                         ' Saturation is treated as a band of 0.00001 MPa around the vapour
                         ' pressure, because an exact floating-point match would almost never
@@ -51,9 +51,9 @@ Module modRegions
     Public Function region_ph(ByVal P As Double, ByVal H As Double) As Integer
         Dim reg As Integer
 
-        If (P < 0.000611657) Or (P > 100) Then ' not defined
+        If (P < gc_Pmin) Or (P > gc_Pmax) Then ' not defined
             reg = 0
-        ElseIf (H < 0.963 * P + 2.2) AndAlso (H < h1_pT(P, 273.15)) Then
+        ElseIf (H < 0.963 * P + 2.2) AndAlso (H < h1_pT(P, gc_TzeroC)) Then
             reg = 0
         ElseIf (P < 16.5292) Then ' 1 or 4 or 2 or 5
             Dim hpmgs, Ts, hvg, hlg, h2max As Double
@@ -133,7 +133,7 @@ Module modRegions
         Dim smin, smax As Double
         ' Region 5 (Gas or Vapour)
         smin = s5_pT(P, 2273.15)
-        If (P < 0.000611657) Or (P > 100) Or (S < 0) Or (S > smin) Then
+        If (P < gc_Pmin) Or (P > gc_Pmax) Or (S < 0) Or (S > smin) Then
             reg = 0
         ElseIf (S > s2_pT(P, 1073.15)) Then ' 5 or 0
             If (P <= 10) Then
@@ -183,23 +183,23 @@ Module modRegions
         Dim T, Tmin, v, xmin, sigma As Double
 
         reg = 0
-        If Not (S < -0.0001545495919) Then
+        If Not (S < gc_Smin) Then
             ' sigma is a line through the origin. For example, S = 5 gives about 1365.7, and
             ' points under it with S below 9.155759395 return 0.
             sigma = S * -2500.9342078 / -9.15591355
-            If Not (S < 9.155759395 And H < sigma) Then
+            If Not (S < gc_Smax And H < sigma) Then
                 If (S <= 3.77828134) Then ' region 4 base, 1 before or 3 before
                     If H < h4_s(S) Then
                         reg = 4
                     ElseIf (S < 3.397782955) Then
-                        T = T1_ps(100, S)
-                        xmin = h1_pT(100, T)
+                        T = T1_ps(gc_Pmax, S)
+                        xmin = h1_pT(gc_Pmax, T)
                         If H < xmin Then reg = 1
                     ElseIf H < hB13_s(S) Then
                         reg = 1
                     Else
-                        T = T3_ps(100, S)
-                        v = v3_ps(100, S)
+                        T = T3_ps(gc_Pmax, S)
+                        v = v3_ps(gc_Pmax, S)
                         xmin = h3_rhoT(1 / v, T)
                         If H < xmin Then reg = 3
                     End If
@@ -207,8 +207,8 @@ Module modRegions
                     If H < h4_s(S) Then
                         reg = 4
                     Else
-                        T = T3_ps(100, S)
-                        v = v3_ps(100, S)
+                        T = T3_ps(gc_Pmax, S)
+                        v = v3_ps(gc_Pmax, S)
                         xmin = h3_rhoT(1 / v, T)
                         If H < xmin Then reg = 3
                     End If
@@ -216,14 +216,14 @@ Module modRegions
                     If H < h4_s(S) Then
                         reg = 4
                     ElseIf (S <= 5.048096828) Then
-                        T = T3_ps(100, S)
-                        v = v3_ps(100, S)
+                        T = T3_ps(gc_Pmax, S)
+                        v = v3_ps(gc_Pmax, S)
                         xmin = h3_rhoT(1 / v, T)
                         If H < xmin Then reg = 3
                     ElseIf (H > 2812.942061) Then ' normally region 2u
                         If (S > 5.09796573397125) Then
-                            T = T2_ps(100, S)
-                            xmin = h2_pT(100, T)
+                            T = T2_ps(gc_Pmax, S)
+                            xmin = h2_pT(gc_Pmax, T)
                             If (H < xmin) Then reg = 2
                         End If
                     ElseIf (H < 2563.592004) Then
@@ -236,7 +236,7 @@ Module modRegions
                 ElseIf (S <= 11.9212156897728) Then ' region 4 base or 2 before
                     ' Beyond 9.155759395, h4_s is skipped, and region 2 lies between the enthalpy
                     ' at 0.000611 MPa and a quartic fit.
-                    If (S > 9.155759395) Then
+                    If (S > gc_Smax) Then
                         Tmin = T2_ps(0.000611, S)
                         sigma = h2_pT(0.000611, Tmin)
                         xmin = -0.07554022 * S ^ 4 + 3.341571 * S ^ 3 - 55.42151 * S ^ 2 + 408.515 * S + 3031.338
@@ -247,8 +247,8 @@ Module modRegions
                         ' Below 6.04048367171238 the region-2 enthalpy at 100 MPa is the cap.
                         ' Above it, a quartic fit in S replaces that cap.
                         If S < 6.04048367171238 Then
-                            T = T2_ps(100, S) ' temp for p = 100 MPa
-                            xmin = h2_pT(100, T)
+                            T = T2_ps(gc_Pmax, S) ' temp for p = 100 MPa
+                            xmin = h2_pT(gc_Pmax, T)
                         Else
                             xmin = -2.988734 * S ^ 4 + 121.4015 * S ^ 3 - 1805.15 * S ^ 2 + 11720.16 * S - 23998.33
                         End If
@@ -270,12 +270,12 @@ Module modRegions
 
         reg = 0
         ' For an out-of-range pressure, Exit Function leaves the result at its default of 0.
-        If (P < 0.000611657) Or (P > 100) Then Exit Function
+        If (P < gc_Pmin) Or (P > gc_Pmax) Then Exit Function
         v = 1 / rho
         If (P < 16.5292) Then ' 1 or 4 or 2 or 5
             ' Below 16.5292 MPa the limits are, in order: liquid at 273.15 K, saturated liquid,
             ' saturated vapour, 1073.15 K, then region 5 up to 10 MPa.
-            If (v < v1_pT(P, 273.15)) Then
+            If (v < v1_pT(P, gc_TzeroC)) Then
                 reg = 0
             ElseIf (v <= v1_pT(P, T4_p(P))) Then
                 reg = 1
@@ -292,7 +292,7 @@ Module modRegions
             Exit Function
         End If
         ' 1 or 3 or 2 only
-        If (v < v1_pT(P, 273.15)) Then
+        If (v < v1_pT(P, gc_TzeroC)) Then
             reg = 0
         ElseIf (v < v1_pT(P, 623.15)) Then
             reg = 1
@@ -300,7 +300,7 @@ Module modRegions
             ' Above 22.06395 MPa there is no two-phase band, so everything between regions 1 and 2
             ' is region 3. Below it, the volumes at the saturated-liquid and saturated-vapour
             ' enthalpies mark off region 4.
-            If (P > 22.06395) Then
+            If (P > gc_Pcrit) Then
                 reg = 3
             Else
                 If v < v3_ph(P, h4L_p(P)) Or v > v3_ph(P, h4V_p(P)) Then

@@ -18,7 +18,7 @@ Public Module modUDF_Fuel
     ''' Reference temperature in kelvin (288.15). Air and fuel inlet temperatures are subtracted
     ''' from it directly, so they must also be given in kelvin.
     ''' </summary>
-    Friend Const Tdatum As Double = 273.15 + 15    'T datum (SG32)
+    Friend Const Tdatum As Double = gc_TzeroC + 15    'T datum (SG32)
     ''' <summary>
     ''' Turns moles of air into mass. It is also used to turn the N2 found in flue gas back into an
     ''' air mass.
@@ -550,8 +550,8 @@ ModErr:
         If g_bNoLicence Then Return -1
 
         'K to C
-        Air_TC = Air_T - 273.15
-        Stk_TC = Stk_T - 273.15
+        Air_TC = Air_T - gc_TzeroC
+        Stk_TC = Stk_T - gc_TzeroC
 
         If Air_TC < -30 Or Air_TC > 150 Then
             AddErrorLog("Invalid air temperature.", "HtrEff_Estim")
@@ -590,8 +590,8 @@ ModErr:
         ' behave the same way. Example: 473.15 K gives 0.994368*200 + 237.05 = 435.92.
         If g_bNoLicence Then Return -1
 
-        If T > 273.15 And T < (273.15 + 1000) Then
-            Return (0.994367909 * (T - 273.15) + 237.0482613)
+        If T > gc_TzeroC And T < (gc_TzeroC + 1000) Then
+            Return (0.994367909 * (T - gc_TzeroC) + 237.0482613)
         Else
             AddErrorLog("Invalid temperature.", "HgasT_O2")
             Return -1
@@ -603,8 +603,8 @@ ModErr:
 
         If g_bNoLicence Then Return -1
 
-        If T > 273.15 And T < (273.15 + 1000) Then
-            Return (1.057176576 * (T - 273.15) + 458.0387346)
+        If T > gc_TzeroC And T < (gc_TzeroC + 1000) Then
+            Return (1.057176576 * (T - gc_TzeroC) + 458.0387346)
         Else
             AddErrorLog("Invalid temperature.", "HgasT_CO2")
             Return -1
@@ -616,8 +616,8 @@ ModErr:
 
         If g_bNoLicence Then Return -1
 
-        If T > 273.15 And T < (273.15 + 1000) Then
-            Return (1.071948502 * (T - 273.15) + 277.9519373)
+        If T > gc_TzeroC And T < (gc_TzeroC + 1000) Then
+            Return (1.071948502 * (T - gc_TzeroC) + 277.9519373)
         Else
             AddErrorLog("Invalid temperature.", "HgasT_N2")
             Return -1
@@ -657,7 +657,7 @@ ModErr:
         Try
             ' Converts to C for the enthalpy fits; below 20 C the function logs and returns -1.
             ' Example: 473.15 K gives 200 C, where fN2 = 3.669 + 176.66 - 20.7 = 159.63.
-            T_stack -= 273.15
+            T_stack -= gc_TzeroC
 
             If T_stack < 20 Then
                 AddSqnceLog("T_stack LOW", HtrName)
@@ -795,7 +795,7 @@ ModErr:
         ' combustion water and stoichiometric-air water.
         Dim SpecWetExh As Double = XsAir_frac * AirH2O + WetH2O
 
-        T_stack -= 273.15
+        T_stack -= gc_TzeroC
 
         Dim H_CO2 As Double = 0.000167 * T_stack ^ 2 + 0.9602 * T_stack - 26.57
         Dim H_H2O As Double = 0.000344 * T_stack ^ 2 + 1.8207 * T_stack - 43.244

@@ -24,7 +24,7 @@ Public Module modUDF_Psychrom
 
         ' Dry bulb within 0.001 of the dew point means saturated air, so the wet bulb equals T;
         ' this skips the bisection and returns kelvin to match Twb_HR_int.
-        If Math.Abs(T - Tdew) < 0.001 Then Return T + 273.15
+        If Math.Abs(T - Tdew) < 0.001 Then Return T + gc_TzeroC
         Dim hr As Double = HR_Tdew_int(Tdew, P) ' Humidity ratio
 
         If hr < 0 Then Return -1
@@ -52,7 +52,7 @@ Public Module modUDF_Psychrom
 
         If g_bNoLicence Then Return -1
 
-        If RH > 0.999 Then Return T + 273.15
+        If RH > 0.999 Then Return T + gc_TzeroC
         Dim hr As Double = HR_RH_int(RH, T, P)
 
         If hr < 0 Then Return -1
@@ -120,7 +120,7 @@ Public Module modUDF_Psychrom
 
         ' Saturated air has its dew point at the dry bulb, so T is returned in kelvin without
         ' inverting the vapour pressure.
-        If RH > 0.999 Then Return T + 273.15
+        If RH > 0.999 Then Return T + gc_TzeroC
         Dim pvap As Double = Pvap_RH_int(RH, T)
 
         If pvap < 0 Then Return -1
@@ -146,7 +146,7 @@ Public Module modUDF_Psychrom
 
         ' A wet bulb at or above the dry bulb, within 0.001, is treated as saturation, so the dew
         ' point equals T.
-        If T - Twb < 0.001 Then Return T + 273.15
+        If T - Twb < 0.001 Then Return T + gc_TzeroC
         Dim hr As Double = HR_Twb_int(Twb, T, P)
         If hr < 0 Then Return -1
         Dim tdew As Double = Tdew_HR_int(hr, T, P)
@@ -229,7 +229,7 @@ Public Module modUDF_Psychrom
             Return -1 ' Not yet have out-of-range functionality
         End If
 
-        Return Tdew + 273.15
+        Return Tdew + gc_TzeroC
 
     End Function
 
@@ -249,9 +249,9 @@ Public Module modUDF_Psychrom
         If HR > 0 Then
             Dim TdewK As Double = Tdew_HR_int(HR, T, P)
             If TdewK < 0 Then Return -1
-            TloC = TdewK - 273.15
+            TloC = TdewK - gc_TzeroC
         Else
-            TloC = -273.15
+            TloC = -gc_TzeroC
         End If
         Dim TrialTwb As Double = (TloC + Tlo) / 2
         While Tlo - TloC > 0.001
@@ -263,7 +263,7 @@ Public Module modUDF_Psychrom
             TrialTwb = (Tlo + TloC) / 2
         End While
 
-        Return TrialTwb + 273.15
+        Return TrialTwb + gc_TzeroC
 
     End Function
 
@@ -445,9 +445,9 @@ Public Module modUDF_Psychrom
 
         ' The correlation works in kelvin, and a separate coefficient set applies at or below
         ' 273.15 K; the result is the saturation pressure in Pa.
-        T += 273.15
+        T += gc_TzeroC
         Dim lnResult As Double
-        If T <= 273.15 Then
+        If T <= gc_TzeroC Then
             lnResult = (-5674.5359 / T) + 6.3925247 - (0.009677843 * T) + (0.00000062215701 * T * T)
             lnResult = lnResult + (0.0000000020747825 * T ^ 3) - (0.00000000000094840240 * T ^ 4) + (4.1635019 * Math.Log(T))
         Else
@@ -580,7 +580,7 @@ Public Module modUDF_Psychrom
 
         ' Mean column temperature in kelvin: the station temperature plus half the lapse over the
         ' altitude.
-        Dim Tave As Double = 273.15 + T + 0.0065 * Altitude / 2
+        Dim Tave As Double = gc_TzeroC + T + 0.0065 * Altitude / 2
 
         ' Scale height R·T/g. With Altitude 1000 and T 15, Tave is 291.4 and H is about 8529, so
         ' the station pressure is multiplied by exp(1000/8529) ≈ 1.124.

@@ -67,7 +67,7 @@ Public Module modUDF_Steam
             End Select
 
             ' Temperatures at or below 273.15 become -1, even when a region formula produced them.
-            If x <= 273.15 Then
+            If x <= gc_TzeroC Then
 
                 TPH_int = -1
 
@@ -131,7 +131,7 @@ Public Module modUDF_Steam
             End Select
 
             ' Enthalpies below 0.0001 are treated as out of range.
-            If x < 0.0001 Then
+            If x < gc_Hmin Then
 
                 HPT_int = -1
 
@@ -340,7 +340,7 @@ L0:
 
             SPT_int = -1
 
-        ElseIf P < 0.000611657 Or T <= 273.15 Then
+        ElseIf P < gc_Pmin Or T <= gc_TzeroC Then
 
             SPT_int = -1
 
@@ -376,7 +376,7 @@ L0:
 
             ' Only entropies below this small negative bound are rejected, so values at or just
             ' under zero pass.
-            If x < -0.0001545495919 Then
+            If x < gc_Smin Then
 
                 SPT_int = -1
 
@@ -398,7 +398,7 @@ L0:
 
         On Error GoTo L0
 
-        If P < 0.000611657 Or T <= 273.15 Then Return -1
+        If P < gc_Pmin Or T <= gc_TzeroC Then Return -1
 
         ' Density is the reciprocal of the specific volume from v_PT.
         Return 1 / mod_Funcs_Int.v_PT(P, T)
@@ -421,7 +421,7 @@ L0:
 
         On Error GoTo L0
 
-        If P < 0.000611657 Then Return -1
+        If P < gc_Pmin Then Return -1
 
         ' Only pressure is bounds-checked here; H goes to v_PH as given.
         Return 1 / mod_Funcs_Int.v_PH(P, H)

@@ -48,7 +48,7 @@ Public Module modUDF_UnitOps
         End If
         ' The comparison is exact, so any other value, however close, is used as given and must
         ' clear the saturation check below.
-        If T_out = 273.15 Then T_out = Tsat_out 'default case if temp is not specified (superheat = enough to avoid condensation)
+        If T_out = gc_TzeroC Then T_out = Tsat_out 'default case if temp is not specified (superheat = enough to avoid condensation)
         If T_out < Tsat_out Then
             AddErrorLog("T_out must be above T_sat.", Name)
             Return aOut_int
@@ -113,7 +113,7 @@ L1:
             AddErrorLog("Invalid outlet pressure.", Name)
             Return aOut_int
         End If
-        If T_out = 273.15 Then T_out = Tsat_out 'default case if temp is not specified (superheat = enough to avoid condensation)
+        If T_out = gc_TzeroC Then T_out = Tsat_out 'default case if temp is not specified (superheat = enough to avoid condensation)
         If T_out < Tsat_out Then
             AddErrorLog("T_out must be above T_sat.", Name)
             Return aOut_int

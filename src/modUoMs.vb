@@ -176,11 +176,11 @@ Module modUoMs
     Public Function toDegC(ByVal Ins As Double) As Double
         If TconvA = 0 Then RUN_Update_UoMs()
         ' Goes through K and subtracts 273.15. With the factors above, 25 → 298.15 → 25.
-        toDegC = TconvA * Ins + TconvB - 273.15 ' degC
+        toDegC = TconvA * Ins + TconvB - gc_TzeroC ' degC
     End Function
     Public Function fromDegC(ByVal Ins As Double) As Double
         ' Adds 273.15 to get K before reversing the factors.
-        fromDegC = ((Ins + 273.15 - TconvB) / TconvA)   ' from degC
+        fromDegC = ((Ins + gc_TzeroC - TconvB) / TconvA)   ' from degC
     End Function
 
     Public Function toSI_H(ByVal Ins As Double) As Double

@@ -90,14 +90,14 @@ Module mod_Funcs_Int
 
     ''' <summary>Saturated liquid enthalpy at temperature T; -1 out of range.</summary>
     Public Function HliqT(ByVal T As Double) As Double
-        If T < 273.15 Or T > gc_Tcrit Then Return -1
+        If T < gc_TzeroC Or T > gc_Tcrit Then Return -1
         If T <= 623.15 Then Return h1_pT(p4_T(T), T)
         Return h4L_p(p4_T(T))
     End Function
 
     ''' <summary>Saturated vapour enthalpy at temperature T; -1 out of range.</summary>
     Public Function HvapT(ByVal T As Double) As Double
-        If T < 273.15 Or T > gc_Tcrit Then Return -1
+        If T < gc_TzeroC Or T > gc_Tcrit Then Return -1
         If T <= 623.15 Then Return h2_pT(p4_T(T), T)
         Return h4V_p(p4_T(T))
     End Function
