@@ -91,7 +91,7 @@ Public Class frmConvertUoM
                     ' The source is kept as sheet-qualified relative A1 text so that it can be
                     ' placed directly into the formula text built by ConvertValue. The sheet name
                     ' is quoted, so names with spaces or punctuation stay valid.
-                    rngSrce = CStr("'" & Replace(.Parent.Name, "'", "''") & "'!" & .Address(False, False, XlReferenceStyle.xlA1))
+                    rngSrce = "'" & Replace(.Parent.Name, "'", "''") & "'!" & .Address(False, False, XlReferenceStyle.xlA1)
                     Me.txtResult.Text = ""
                 Else
                     rngTrgt = rng

@@ -547,7 +547,7 @@ Public Module modMenuCalls
             ' From MolW at offset 23, R[-23] reaches the fuel name value in row 0, and R[-21] to
             ' R[-2] reach the component fractions at offsets 2 to 21. The HHV and LHV formulas
             ' below widen these offsets by 2 and 3 to reach the same cells from lower rows.
-            strTemp = "=GasFuel_MW(R[-" & Trim(Str(23)) & "]C[0],R[-" & Trim(Str(21)) & "]C[0]:R[-2]C[0])"
+            strTemp = "=GasFuel_MW(R[-23]C[0],R[-21]C[0]:R[-2]C[0])"
             rngMaster.Offset(nI, 1).FormulaR1C1 = strTemp
             rngMaster.Offset(nI, 1).NumberFormat = "#.0"
 
@@ -563,7 +563,7 @@ Public Module modMenuCalls
 
             nI += 1
             rngMaster.Offset(nI, 0).Value2 = "HHV"
-            strTemp = "=GasFuel_HHV(R[-" & Trim(Str(25)) & "]C[0],R[-" & Trim(Str(23)) & "]C[0]:R[-4]C[0])"
+            strTemp = "=GasFuel_HHV(R[-25]C[0],R[-23]C[0]:R[-4]C[0])"
             rngMaster.Offset(nI, 1).FormulaR1C1 = strTemp
             rngMaster.Offset(nI, 1).NumberFormat = "#,##0"
             rngMaster.Offset(nI, 2).Formula = "=uomH"
@@ -575,7 +575,7 @@ Public Module modMenuCalls
         rngMaster.Offset(nI, 0).Value2 = "LHV"
 
         If FuelType = modGlobals.enumFuel.Gas Then
-            strTemp = "=GasFuel_LHV(R[-" & Trim(Str(26)) & "]C[0],R[-" & Trim(Str(24)) & "]C[0]:R[-5]C[0])"
+            strTemp = "=GasFuel_LHV(R[-26]C[0],R[-24]C[0]:R[-5]C[0])"
         ElseIf FuelType = modGlobals.enumFuel.Liq Then
             ' From offset 4, R[-4] to R[-1] pass the fuel name and the WatsonK, API and S values
             ' at offsets 0 to 3.

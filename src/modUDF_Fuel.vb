@@ -436,37 +436,28 @@ ModErr:
 
     <ExcelFunction(IsHidden:=True)>
     Public Function SpecAir_from_N2out_int(N2_wtFrac As Double) As Double
-        Dim Result As Double
         ' Flue N2 mass divided by 28 gives moles of N2; dividing by 0.79 and multiplying by Air_MW
         ' gives an air mass. Example: 15.131/28/0.79*28.85 = 19.73, close to the 19.734 air mass
         ' in the CH4 case of GasFuel_SpecExhst_int.
-        Result = N2_wtFrac / 28 / 0.79 * Air_MW
-
-        Return Result
+        Return N2_wtFrac / 28 / 0.79 * Air_MW
     End Function
 
 
     <ExcelFunction(IsHidden:=True)>
     Public Function MolComp_LHV(nC As Double, nH As Double, nO As Double, nS As Double) As Double
-        Dim result As Double = 0
-
-        Return result
+        Return 0
 
     End Function
 
     <ExcelFunction(IsHidden:=True)>
     Public Function MolComp_SpecAir(nC As Double, nH As Double, nO As Double, nS As Double) As Double
-        Dim result As Double = 0
-
-        Return result
+        Return 0
 
     End Function
 
     <ExcelFunction(IsHidden:=True)>
     Public Function MolComp_SpecExhst(nC As Double, nH As Double, nO As Double, nS As Double) As Double
-        Dim result As Double = 0
-
-        Return result
+        Return 0
 
     End Function
 
