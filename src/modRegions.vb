@@ -8,7 +8,7 @@ Module modRegions
 
     Public Function region_pT(ByVal P As Double, ByVal T As Double) As Integer
         Dim reg As Integer
-        Dim Psat, hpmgs As Double
+        Dim PB23, Pvap As Double
         ' Region 5 is reached only below 10 MPa. T of exactly 1073.15 falls to the next branch,
         ' and T of exactly 273.15 returns 0.
         If (T > 1073.15) And (T < 2273.15) And (P > gc_Pmin) And (P < 10) Then ' 1b/5
@@ -17,15 +17,15 @@ Module modRegions
             ' Above 623.15 K the B23 pressure separates region 2 from region 3. For example, T =
             ' 700 gives B23p_T of about 30.48, so P = 25 is region 2 and P = 40 is region 3.
             If (T > 623.15) Then ' 1a or 3 or 2
-                Psat = B23p_T(T)
-                If (P > Psat) Then ' 1a or 3
+                PB23 = B23p_T(T)
+                If (P > PB23) Then ' 1a or 3
                     reg = 3
                     If (T < gc_Tcrit) Then '1a or 4 or 3
-                        hpmgs = p4_T(T) 'vapor pressure
+                        Pvap = p4_T(T) 'vapor pressure
                         ' Saturation is treated as a band of 0.00001 MPa around the vapour
                         ' pressure, because an exact floating-point match would almost never
                         ' happen.
-                        If (Abs(P - hpmgs) < 0.00001) Then
+                        If (Abs(P - Pvap) < 0.00001) Then
                             reg = 4
                         End If
                     End If
@@ -33,10 +33,10 @@ Module modRegions
                     reg = 2
                 End If
             Else ' 1a or 4 or 2
-                hpmgs = p4_T(T) 'vapor pressure
-                If (Abs(P - hpmgs) < 0.00001) Then
+                Pvap = p4_T(T) 'vapor pressure
+                If (Abs(P - Pvap) < 0.00001) Then
                     reg = 4
-                ElseIf (P > hpmgs) Then
+                ElseIf (P > Pvap) Then
                     reg = 1
                 Else
                     reg = 2
@@ -56,7 +56,7 @@ Module modRegions
         ElseIf (H < 0.963 * P + 2.2) AndAlso (H < h1_pT(P, gc_TzeroC)) Then
             reg = 0
         ElseIf (P < 16.5292) Then ' 1 or 4 or 2 or 5
-            Dim hpmgs, Ts, hvg, hlg, h2max As Double
+            Dim hBound, Ts, hvg, hlg, h5max As Double
             Ts = T4_p(P) ' saturation temp
             ' A cheap fit estimates saturated-liquid enthalpy. The exact h1_pT at the saturation
             ' temperature replaces it only when H is within 100 kJ/kg, where the choice of region
@@ -78,16 +78,16 @@ Module modRegions
                     If (H < 4000) Then
                         reg = 2
                     Else
-                        hpmgs = h2_pT(P, 1073.15)
-                        If (H <= hpmgs) Then ' region 2
+                        hBound = h2_pT(P, 1073.15)
+                        If (H <= hBound) Then ' region 2
                             reg = 2
                         ElseIf (P > 10) Then
                             reg = 0
                         Else
                             ' Region 5 is capped by its enthalpy at 2273.15 K, and the test just
                             ' above limits it to 10 MPa.
-                            h2max = h5_pT(P, 2273.15)
-                            If (H < h2max) Then
+                            h5max = h5_pT(P, 2273.15)
+                            If (H < h5max) Then
                                 reg = 5
                             Else
                                 reg = 0
@@ -97,18 +97,18 @@ Module modRegions
                 End If
             End If
         Else ' 1 or 3 or 2 or 5
-            Dim hpmgs, Psat As Double
+            Dim hBound, Psat As Double
             ' Above 16.5292 MPa, the 623.15 K enthalpy caps region 1 and the enthalpy at the B23
             ' temperature caps region 3. Between the two, p3sat_h decides between region 3
             ' (pressure above saturation) and region 4.
-            hpmgs = h1_pT(P, 623.15)
-            If (H < hpmgs) Then ' region 1
+            hBound = h1_pT(P, 623.15)
+            If (H < hBound) Then ' region 1
                 reg = 1
             Else
-                Dim Tsat As Double
-                Tsat = B23T_p(P)
-                hpmgs = h2_pT(P, Tsat)
-                If (H < hpmgs) Then ' region 3 or 4
+                Dim TB23 As Double
+                TB23 = B23T_p(P)
+                hBound = h2_pT(P, TB23)
+                If (H < hBound) Then ' region 3 or 4
                     Psat = p3sat_h(H)
                     If (P > Psat) Then
                         reg = 3
@@ -116,8 +116,8 @@ Module modRegions
                         reg = 4
                     End If
                 Else
-                    hpmgs = h2_pT(P, 1073.15)
-                    If (H < hpmgs) Then
+                    hBound = h2_pT(P, 1073.15)
+                    If (H < hBound) Then
                         reg = 2
                     Else
                         reg = 0
@@ -180,28 +180,28 @@ Module modRegions
     ''' </summary>
     Public Function Region_hs(ByVal H As Double, ByVal S As Double) As Integer
         Dim reg As Integer
-        Dim T, Tmin, v, xmin, sigma As Double
+        Dim T, Tmin, v, hMax, hMin As Double
 
         reg = 0
         If Not (S < gc_Smin) Then
-            ' sigma is a line through the origin. For example, S = 5 gives about 1365.7, and
+            ' hMin is a line through the origin. For example, S = 5 gives about 1365.7, and
             ' points under it with S below 9.155759395 return 0.
-            sigma = S * -2500.9342078 / -9.15591355
-            If Not (S < gc_Smax And H < sigma) Then
+            hMin = S * -2500.9342078 / -9.15591355
+            If Not (S < gc_Smax And H < hMin) Then
                 If (S <= 3.77828134) Then ' region 4 base, 1 before or 3 before
                     If H < h4_s(S) Then
                         reg = 4
                     ElseIf (S < 3.397782955) Then
                         T = T1_ps(gc_Pmax, S)
-                        xmin = h1_pT(gc_Pmax, T)
-                        If H < xmin Then reg = 1
+                        hMax = h1_pT(gc_Pmax, T)
+                        If H < hMax Then reg = 1
                     ElseIf H < hB13_s(S) Then
                         reg = 1
                     Else
                         T = T3_ps(gc_Pmax, S)
                         v = v3_ps(gc_Pmax, S)
-                        xmin = h3_rhoT(1 / v, T)
-                        If H < xmin Then reg = 3
+                        hMax = h3_rhoT(1 / v, T)
+                        If H < hMax Then reg = 3
                     End If
                 ElseIf (S <= 4.41202148223476) Then ' region 4 base or 3 before
                     If H < h4_s(S) Then
@@ -209,8 +209,8 @@ Module modRegions
                     Else
                         T = T3_ps(gc_Pmax, S)
                         v = v3_ps(gc_Pmax, S)
-                        xmin = h3_rhoT(1 / v, T)
-                        If H < xmin Then reg = 3
+                        hMax = h3_rhoT(1 / v, T)
+                        If H < hMax Then reg = 3
                     End If
                 ElseIf (S <= 5.260578707) Then ' region 4 base, 3 before or 2 before
                     If H < h4_s(S) Then
@@ -218,13 +218,13 @@ Module modRegions
                     ElseIf (S <= 5.048096828) Then
                         T = T3_ps(gc_Pmax, S)
                         v = v3_ps(gc_Pmax, S)
-                        xmin = h3_rhoT(1 / v, T)
-                        If H < xmin Then reg = 3
+                        hMax = h3_rhoT(1 / v, T)
+                        If H < hMax Then reg = 3
                     ElseIf (H > 2812.942061) Then ' normally region 2u
                         If (S > 5.09796573397125) Then
                             T = T2_ps(gc_Pmax, S)
-                            xmin = h2_pT(gc_Pmax, T)
-                            If (H < xmin) Then reg = 2
+                            hMax = h2_pT(gc_Pmax, T)
+                            If (H < hMax) Then reg = 2
                         End If
                     ElseIf (H < 2563.592004) Then
                         reg = 3
@@ -238,9 +238,9 @@ Module modRegions
                     ' at 0.000611 MPa and a quartic fit.
                     If (S > gc_Smax) Then
                         Tmin = T2_ps(0.000611, S)
-                        sigma = h2_pT(0.000611, Tmin)
-                        xmin = -0.07554022 * S ^ 4 + 3.341571 * S ^ 3 - 55.42151 * S ^ 2 + 408.515 * S + 3031.338
-                        If (H > sigma And H < xmin) Then reg = 2
+                        hMin = h2_pT(0.000611, Tmin)
+                        hMax = -0.07554022 * S ^ 4 + 3.341571 * S ^ 3 - 55.42151 * S ^ 2 + 408.515 * S + 3031.338
+                        If (H > hMin And H < hMax) Then reg = 2
                     ElseIf (H < h4_s(S)) Then
                         reg = 4
                     Else
@@ -248,11 +248,11 @@ Module modRegions
                         ' Above it, a quartic fit in S replaces that cap.
                         If S < 6.04048367171238 Then
                             T = T2_ps(gc_Pmax, S) ' temp for p = 100 MPa
-                            xmin = h2_pT(gc_Pmax, T)
+                            hMax = h2_pT(gc_Pmax, T)
                         Else
-                            xmin = -2.988734 * S ^ 4 + 121.4015 * S ^ 3 - 1805.15 * S ^ 2 + 11720.16 * S - 23998.33
+                            hMax = -2.988734 * S ^ 4 + 121.4015 * S ^ 3 - 1805.15 * S ^ 2 + 11720.16 * S - 23998.33
                         End If
-                        If (H < xmin) Then reg = 2
+                        If (H < hMax) Then reg = 2
                     End If
                 End If
             End If
@@ -394,22 +394,22 @@ Module modRegions
     End Function
 
     ''' <summary>
-    ''' Gives the B23 temperature from h and s over 25 terms, scaled by 900 K. sigma_2 holds the
+    ''' Gives the B23 temperature from h and s over 25 terms, scaled by 900 K. ts holds the
     ''' running sum, and Region_hs passes the result to B23p_T.
     ''' </summary>
     Public Function TB23_hs(ByVal H As Double, ByVal S As Double) As Double
         Dim n As Integer
-        Dim eta, sigma, sigma_2 As Double
+        Dim eta, sigma, ts As Double
         Dim I1() As Integer = {-12, -10, -8, -4, -3, -2, -2, -2, -2, 0, 1, 1, 1, 3, 3, 5, 6, 6, 8, 8, 8, 12, 12, 14, 14}
         Dim I2() As Integer = {10, 8, 3, 4, 3, -6, 2, 3, 4, 0, -3, -2, 10, -2, -1, -5, -6, -3, -8, -2, -1, -12, -1, -12, 1}
         Dim n4() As Double = {0.00062909626082981, -0.000823453502583165, 5.15446951519474E-08, -1.17565945784945, 3.48519684726192, -0.00000000000507837382408313, -2.84637670005479, -2.36092263939673, 6.01492324973779, 1.48039650824546, 0.000360075182221907, -0.0126700045009952, -1221843.32521413, 0.149276502463272, 0.698733471798484, -0.0252207040114321, 0.0147151930985213, -1.08618917681849, -0.000936875039816322, 81.9877897570217, -182.041861521835, 0.00000261907376402688, -29162.6417025961, 0.0000140660774926165, 7832370.62349385}
         sigma = S / 5.3 - 0.864
         eta = H / 3000 - 0.727
-        sigma_2 = 0
+        ts = 0
         For n = 0 To 24
-            sigma_2 = sigma_2 + n4(n) * eta ^ I1(n) * sigma ^ I2(n)
+            ts = ts + n4(n) * eta ^ I1(n) * sigma ^ I2(n)
         Next n
-        TB23_hs = sigma_2 * 900
+        TB23_hs = ts * 900
 
     End Function
 
