@@ -222,12 +222,12 @@ L1:
         End If
         ' No saturation lookup is made; the value is whatever TPH_int returns for P_out and H_in,
         ' and a non-positive result counts as failure.
-        Dim T_sat As Double = TPH_int(P_out, H_in)
-        If T_sat <= 0 Then
+        Dim T_out As Double = TPH_int(P_out, H_in)
+        If T_out <= 0 Then
             AddErrorLog("Failed to calculate T_out.", Name)
             Return -1
         End If
-        LD_T_out_int = T_sat
+        LD_T_out_int = T_out
         AddSqnceLog("LD_T_out OK.", Name)
         Exit Function
 L0:
@@ -364,7 +364,7 @@ L1:
     ''' </summary>
     <ExcelFunction(IsHidden:=True)>
     Public Function Turb_Effic2_int(ByVal Name As String, F_in As Double, P_in As Double, H_in As Double, P_out As Double, W_out As Double) As Double(,)
-        Dim Effic As Double, H_out As Double, Qual_out As Double, W_try As Double, aOut_int(2, 0) As Double
+        Dim Effic As Double, H_out As Double, Qual_out As Double, H_out_ideal As Double, aOut_int(2, 0) As Double
 
         aOut_int(0, 0) = -1
         aOut_int(1, 0) = -1
@@ -386,10 +386,10 @@ L1:
         End If
         If H_in = 0 Then H_in = HsatPX_int(P_in, 1) + 300 'default condition if no H_in is given
         Dim Delta_H_ent As Double = 0
-        ' Called at efficiency 1 only to obtain the ideal drop in Delta_H_ent; W_try receives the
+        ' Called at efficiency 1 only to obtain the ideal drop in Delta_H_ent; H_out_ideal receives the
         ' returned enthalpy and is used solely to detect failure.
-        W_try = Hout_isentr(P_in, H_in, P_out, 1, Delta_H_ent, True)
-        If W_try <= 0 Then
+        H_out_ideal = Hout_isentr(P_in, H_in, P_out, 1, Delta_H_ent, True)
+        If H_out_ideal <= 0 Then
             AddErrorLog("Error in Hout_isentr.", Name)
             Return aOut_int
         End If
@@ -662,7 +662,7 @@ L0:
     Public Function Boiler_int(ByVal Name As String, F_stm As Double, P_stm As Double, T_stm As Double, H_bfw As Double, X_bd As Double, Eff As Double, H_stm As Double, H_bd As Double) As Double(,)
         ' Fired boiler: from the steam make and the blowdown fraction it returns feedwater,
         ' blowdown, fuel heat and heat lost, in that order.
-        Dim FQH_req As Double, FQH_loss As Double, F_bd As Double, Q_fuel As Double, aOut_int(3, 0) As Double
+        Dim F_bfw As Double, Q_loss As Double, F_bd As Double, Q_fuel As Double, aOut_int(3, 0) As Double
 
         aOut_int(0, 0) = -1
         aOut_int(1, 0) = -1
@@ -696,23 +696,23 @@ L0:
         If H_bd <= 0 Then H_bd = HsatPX_int(P_stm, 0)
         ' X_bd is a fraction of the feedwater, so feed = steam / (1 − X_bd). Example: F_stm = 90
         ' with X_bd = 0.1 gives 100 feed and 10 blowdown.
-        FQH_req = F_stm / (1 - X_bd)
-        F_bd = FQH_req - F_stm
+        F_bfw = F_stm / (1 - X_bd)
+        F_bd = F_bfw - F_stm
         Q_fuel = 0
         ' Fuel heat is the enthalpy the steam and blowdown gain over the feedwater, divided by
         ' efficiency; with zero steam it stays 0.
-        If F_stm > 0 Then Q_fuel = (F_stm * H_stm + F_bd * H_bd - FQH_req * H_bfw) / Eff
+        If F_stm > 0 Then Q_fuel = (F_stm * H_stm + F_bd * H_bd - F_bfw * H_bfw) / Eff
         If Q_fuel < 0 Then
             AddErrorLog("Negative fuel duty calculated.", Name)
             Return aOut_int
         End If
-        ' The loss is the share of fuel heat not taken up, so Q_fuel − FQH_loss is the heat
+        ' The loss is the share of fuel heat not taken up, so Q_fuel − Q_loss is the heat
         ' absorbed.
-        FQH_loss = Q_fuel * (1 - Eff)
-        aOut_int(0, 0) = FQH_req
+        Q_loss = Q_fuel * (1 - Eff)
+        aOut_int(0, 0) = F_bfw
         aOut_int(1, 0) = F_bd
         aOut_int(2, 0) = Q_fuel
-        aOut_int(3, 0) = FQH_loss
+        aOut_int(3, 0) = Q_loss
         AddSqnceLog("Boiler OK.", Name)
         Return aOut_int
 L1:
@@ -724,7 +724,7 @@ L1:
     Public Function WHB_int(ByVal Name As String, Q_wh As Double, P_stm As Double, T_stm As Double, H_bfw As Double, X_bd As Double, H_stm As Double, H_bd As Double) As Double(,)
         ' Waste-heat boiler: the steam a given heat duty can raise, with blowdown; the rows are
         ' steam, feedwater and blowdown.
-        Dim F_stm As Double, F_bd As Double, FQH_req As Double, aOut_int(2, 0) As Double
+        Dim F_stm As Double, F_bd As Double, F_bfw As Double, aOut_int(2, 0) As Double
 
         aOut_int(0, 0) = -1
         aOut_int(1, 0) = -1
@@ -759,9 +759,9 @@ L1:
             AddErrorLog("Negative steam flow calculated.", Name)
             Return aOut_int
         End If
-        FQH_req = F_bd * F_stm + F_stm
+        F_bfw = F_bd * F_stm + F_stm
         aOut_int(0, 0) = F_stm
-        aOut_int(1, 0) = FQH_req
+        aOut_int(1, 0) = F_bfw
         aOut_int(2, 0) = F_bd * F_stm
         AddSqnceLog("WHB OK.", Name)
         Return aOut_int
@@ -902,7 +902,7 @@ L1:
     ''' </summary>
     <ExcelFunction(IsHidden:=True)>
     Public Function Header_int_OLD(ByVal Name As String, F_in As Double, Q_in As Double, H_vi As Double, F_out As Double, P_hdr As Double, Q_loss As Double, T_ctl As Double, H_wtr As Double) As Double(,)
-        Dim H_in_excess As Double, H_in_wtr_prht As Double, X_in As Double, H_in_prht As Double
+        Dim H_in_excess As Double, F_wtr As Double, X_in As Double, F_liq As Double
         Dim aOut_int(4, 0) As Double
         aOut_int(4, 0) = -1
         If CantCalculate(Name) Then Return aOut_int
@@ -935,7 +935,7 @@ L1:
             H_gen = Q_gen / F_in
         End If
         Dim H_v As Double, H_a As Double, H_b As Double, H_c As Double 'coefficients in quadratic formula
-        Dim H_cond_opt As Double 'Condensate make-up in opt case
+        Dim F_cond As Double 'Condensate make-up in opt case
         'Controlled desuperheating, if no T_ctl, moves to flash
         If T_ctl > 0 Then
             ' The desuperheating water must be given and must lie below saturated vapour at header
@@ -957,13 +957,13 @@ L1:
             ' Water that cools the generated heat to the setpoint, from Q_gen + W×H_wtr = (F_in +
             ' W)×H_hdr_set. Example: Q_gen = 300000, F_in = 100, H_hdr_set = 2900, H_wtr = 400
             ' give W = 10000/2500 = 4.
-            H_in_wtr_prht = (Q_gen - F_in * H_hdr_set) / (H_hdr_set - H_wtr)
+            F_wtr = (Q_gen - F_in * H_hdr_set) / (H_hdr_set - H_wtr)
 
-            'If controland flow rate, S=F_in + H_in_wtr_prht
-            If F_in + H_in_wtr_prht >= F_out Then 'no need for flash
+            'If controland flow rate, S=F_in + F_wtr
+            If F_in + F_wtr >= F_out Then 'no need for flash
                 ' When inlet plus water already covers F_out, the surplus goes to X_in, and the
                 ' jump to L0 keeps H_hdr_set at the setpoint enthalpy.
-                X_in = F_in + H_in_wtr_prht - F_out
+                X_in = F_in + F_wtr - F_out
                 GoTo L0
             End If
             'If control and incomplete flow rate, compute make-up condensate to meet S & h_hdr_set
@@ -977,63 +977,63 @@ L1:
             H_a = Q_gen + H_vi * (2 * F_out - F_in) - H_wtr * F_out - FHT_hdr_set
             H_b = F_out * (FHT_hdr_set - Q_gen + H_vi * (F_in - F_out))
             H_c = Math.Sqrt(H_a * H_a - 4 * H_v * H_b)
-            H_in_wtr_prht = (-H_a + H_c) / (2 * H_v)
+            F_wtr = (-H_a + H_c) / (2 * H_v)
             ' A negative root means the setpoint cannot be held: the water is zeroed and execution
             ' falls through to the flash calculation below rather than returning.
-            If H_in_wtr_prht < 0 Then
+            If F_wtr < 0 Then
                 AddErrorLog("Unable to meet control temperature.", Name)
-                H_in_wtr_prht = 0
+                F_wtr = 0
             Else
-                H_cond_opt = F_out - F_in - H_in_wtr_prht
+                F_cond = F_out - F_in - F_wtr
                 GoTo L0
             End If
         End If
         'If no flash steam, H_a = 0
-        H_in_prht = F_in * (1 - XPH_int(P_hdr, H_gen))
+        F_liq = F_in * (1 - XPH_int(P_hdr, H_gen))
         ' The liquid in the inlet at header pressure is computed first; if the remaining vapour
         ' covers F_out, the surplus vapour is X_in and no make-up is computed.
-        If F_in - H_in_prht >= F_out Then 'case no flash steam
-            X_in = F_in - F_out - H_in_prht
+        If F_in - F_liq >= F_out Then 'case no flash steam
+            X_in = F_in - F_out - F_liq
         Else 'There is flash steam (exclusive of controlled desuperheating) or vapor to PRHT
             'Iteration
-            H_in_prht = 1
+            F_liq = 1
             ' The start values 1 and 0 differ by more than the 1e-4 tolerance, so the loop always
             ' runs at least once.
-            Dim H_pre As Double = 0 'previous iteration PRHT condensate load
+            Dim F_liq_pre As Double = 0 'previous iteration PRHT condensate load
             H_v = 2 * H_vi
             H_a = Q_gen + H_vi * (F_in - F_out)
             H_b = Q_gen * (F_in - F_out)
             H_c = Math.Sqrt(H_a * H_a - 2 * H_v * H_b)
-            ' H_cond_min, the positive root of a second quadratic, is the make-up used on passes
+            ' F_cond_min, the positive root of a second quadratic, is the make-up used on passes
             ' where no liquid has yet been found.
-            Dim H_cond_min As Double = (-H_a + H_c) / H_v
+            Dim F_cond_min As Double = (-H_a + H_c) / H_v
             ' Each pass takes the last liquid flow and sizes the H_vi make-up so that vapour F_out
             ' and that liquid at saturation balance the heat. It then remixes to a new H_gen and
             ' recomputes the liquid from its quality, stopping when two successive liquid flows
             ' agree within 1e-4.
-            Do While Math.Abs(H_in_prht - H_pre) > 1 / 10000
-                H_in_prht = H_pre
-                If H_in_prht > 0 Then
-                    H_cond_opt = (F_out * H_vap + H_in_prht * H_liq - Q_gen) / H_vi
+            Do While Math.Abs(F_liq - F_liq_pre) > 1 / 10000
+                F_liq = F_liq_pre
+                If F_liq > 0 Then
+                    F_cond = (F_out * H_vap + F_liq * H_liq - Q_gen) / H_vi
                 Else
-                    H_cond_opt = H_cond_min
+                    F_cond = F_cond_min
                 End If
-                H_gen = (Q_gen + H_cond_opt * H_vi) / (F_in + H_cond_opt)
-                H_pre = (F_in + H_cond_opt) * (1 - XPH_int(P_hdr, H_gen))
+                H_gen = (Q_gen + F_cond * H_vi) / (F_in + F_cond)
+                F_liq_pre = (F_in + F_cond) * (1 - XPH_int(P_hdr, H_gen))
             Loop
         End If
         ' The header enthalpy is saturated vapour when liquid remains and the mixed enthalpy
         ' otherwise; the controlled-desuperheating jumps to L0 skip this step.
-        If H_in_prht > 0 Then
+        If F_liq > 0 Then
             H_hdr_set = H_vap
         Else
             H_hdr_set = H_gen
         End If
 L0:
-        aOut_int(0, 0) = H_cond_opt
+        aOut_int(0, 0) = F_cond
         aOut_int(1, 0) = X_in
-        aOut_int(2, 0) = H_in_prht
-        aOut_int(3, 0) = H_in_wtr_prht
+        aOut_int(2, 0) = F_liq
+        aOut_int(3, 0) = F_wtr
         aOut_int(4, 0) = H_hdr_set
         AddSqnceLog("Header OK.", Name)
         Return aOut_int
@@ -1049,8 +1049,8 @@ L2:
     '***********************************************************************************
     <ExcelFunction(IsHidden:=True)>
     Public Function Pump_H_int(ByVal Name As String, P_in As Double, H_in As Double, P_out As Double, Eff As Double) As Double
-        'H_out_s - entropy at P_in and H_in, used for the isentropic compression to P_out
-        Dim H_out_s As Double
+        'S_in - entropy at P_in and H_in, used for the isentropic compression to P_out
+        Dim S_in As Double
         ' Pump outlet enthalpy: SPH_int gives the inlet entropy, HPS_int the isentropic enthalpy
         ' at P_out, and the rise is divided by efficiency. Example: H_in = 400 and an isentropic
         ' outlet of 405 at Eff = 0.5 give 410. Unlike the turbine functions, Eff = 0 is rejected
@@ -1067,8 +1067,8 @@ L2:
             Return -1
         End If
         'On the liquid side
-        H_out_s = SPH_int(P_in, H_in)
-        Pump_H_int = H_in + (HPS_int(P_out, H_out_s) - H_in) / Eff 'H_out
+        S_in = SPH_int(P_in, H_in)
+        Pump_H_int = H_in + (HPS_int(P_out, S_in) - H_in) / Eff 'H_out
         AddSqnceLog("Pump_H OK.", Name)
         Exit Function
 L0:
@@ -1086,7 +1086,7 @@ L0:
         ' cost saved per running hour, corrected peak demand, annual net savings, reactive power
         ' to add, its cost and simple payback. The rows are not preset, so they stay 0 on failure
         ' and whenever the guard below is false.
-        Dim PwrLoss As Double, PwrSaved As Double, DmndSaved As Double, EnergySaved As Double, PFC_savings As Double,
+        Dim PwrLoss As Double, PwrSaved As Double, PeakDmnd2 As Double, EnergySaved As Double, PFC_savings As Double,
     QPFC As Double, PFC_cost As Double, PayBack As Double, aOut_int(7, 0) As Double
         If CantCalculate(Name) Then Return aOut_int
         If bShowLog Then myCalcLog.UseWaitCursor = True
@@ -1108,20 +1108,20 @@ L0:
             End If
             'if PFcrit = 1 and PF2 = 1, no saving will occur
             EnergySaved = PwrSaved * Pwr_price
-            ' DmndSaved holds the peak demand scaled by PF1/PF2, the demand after correction, and
-            ' the saving counted below is PeakDmnd1 − DmndSaved; a peak of 500 going from 0.8 to
+            ' PeakDmnd2 holds the peak demand scaled by PF1/PF2, the demand after correction, and
+            ' the saving counted below is PeakDmnd1 − PeakDmnd2; a peak of 500 going from 0.8 to
             ' 0.95 gives 421.05, a reduction of 78.95.
-            DmndSaved = PF1 / PF2 * PeakDmnd1
-            PFC_savings = EnergySaved * 8760 + DmndChrg * (PeakDmnd1 - DmndSaved) * 12 - PFCmaint_cost
-            'If DmndChrg = 10500000$/kW-10yrs and DmndSaved = 100kW => MaxSavings = $10.5M/yr (8760hr running assumed)
+            PeakDmnd2 = PF1 / PF2 * PeakDmnd1
+            PFC_savings = EnergySaved * 8760 + DmndChrg * (PeakDmnd1 - PeakDmnd2) * 12 - PFCmaint_cost
+            'If DmndChrg = 10500000$/kW-10yrs and PeakDmnd1 - PeakDmnd2 = 100kW => MaxSavings = $10.5M/yr (8760hr running assumed)
 
             If PFC_savings > 0 Then
                 'Reactive power to be added to improve PF to desired value
-                Dim TanPhi2 As Double
+                Dim dTanPhi As Double
                 ' The reactive power needed is real power times the change in tan φ. Example:
                 ' tan(acos 0.8) = 0.75 and tan(acos 0.95) = 0.3287, so PwrAbs = 1000 needs 421.3.
-                TanPhi2 = Math.Tan(Math.Acos(PF1)) - Math.Tan(Math.Acos(PF2)) 'tan(acos(x) = SQRT(1-x*x)/x
-                QPFC = PwrAbs * TanPhi2
+                dTanPhi = Math.Tan(Math.Acos(PF1)) - Math.Tan(Math.Acos(PF2)) 'tan(acos(x) = SQRT(1-x*x)/x
+                QPFC = PwrAbs * dTanPhi
                 'PFC cost
                 PFC_cost = QPFC * PFC_price
                 ' Payback is correction cost over annual net savings; when savings are not
@@ -1131,7 +1131,7 @@ L0:
             aOut_int(0, 0) = PwrLoss
             aOut_int(1, 0) = PwrSaved
             aOut_int(2, 0) = EnergySaved
-            aOut_int(3, 0) = DmndSaved
+            aOut_int(3, 0) = PeakDmnd2
             aOut_int(4, 0) = PFC_savings
             aOut_int(5, 0) = QPFC
             aOut_int(6, 0) = PFC_cost
