@@ -258,7 +258,7 @@ ModErr:
             Dim TotalAir As Double = TotalO2 + N2
             ' Mass balance: flue mass per unit fuel mass equals the fuel itself (1) plus the air
             ' mass.
-            Dim ExhMW As Double = 1 + TotalAir * Air_MW / MW_Fuel
+            Dim ExhMass As Double = 1 + TotalAir * Air_MW / MW_Fuel
 
             ' Dividing moles per mole of fuel by the fuel MW gives mass per unit fuel mass. N2
             ' already in the fuel (index 18) is added to the N2 from air.
@@ -271,7 +271,7 @@ ModErr:
                 ' N2, CO2, O2 or SO2. For pure CH4 at 0.03 stack O2: excess O2 is 0.2983 mol, N2
                 ' 8.646 mol, and flue total 20.734. That gives N2 15.131, CO2 2.75 and O2 0.597,
                 ' leaving 2.256 for H2O.
-                FlueComp(4, 0) = ExhMW - FlueComp(0, 0) - FlueComp(1, 0) - FlueComp(2, 0) - FlueComp(3, 0)
+                FlueComp(4, 0) = ExhMass - FlueComp(0, 0) - FlueComp(1, 0) - FlueComp(2, 0) - FlueComp(3, 0)
                 If FlueComp(4, 0) < 0 Then GoTo ModErr
             Else
                 FlueComp(4, 0) = 0
@@ -507,13 +507,13 @@ ModErr:
         Dim TotalO2 As Double = StoichO2 + ExcessO2
         Dim N2 As Double = TotalO2 * N2ratio
         Dim TotalAir As Double = TotalO2 + N2
-        Dim ExhMW As Double = 1 + TotalAir * Air_MW / 1000
+        Dim ExhMass As Double = 1 + TotalAir * Air_MW / 1000
 
         FlueComp(0, 0) = N2 * 28 / 1000
         FlueComp(1, 0) = StoichCO2 * 44 / 1000
         FlueComp(2, 0) = ExcessO2 * 32 / 1000
         FlueComp(3, 0) = StoichSO2 * 64 / 1000
-        FlueComp(4, 0) = ExhMW - FlueComp(0, 0) - FlueComp(1, 0) - FlueComp(2, 0) - FlueComp(3, 0)
+        FlueComp(4, 0) = ExhMass - FlueComp(0, 0) - FlueComp(1, 0) - FlueComp(2, 0) - FlueComp(3, 0)
         FlueComp(5, 0) = ExcessO2 / StoichO2
 
         CalcExhaust = FlueComp
@@ -630,7 +630,7 @@ ModErr:
         Dim Q_gas_exit As Double,
             Q_unacc As Double,
             Q_air_leakage As Double,
-            Q_air_in As Double,
+            Q_supply As Double,
             Eff_Firing As Double
         Dim fCO2 As Double,
             fN2 As Double,
@@ -677,9 +677,9 @@ ModErr:
             ' Heat in is fuel LHV plus air sensible heat. Efficiency is what remains after flue
             ' and leakage losses, as a fraction of that heat in, and results outside 0 to 1 are
             ' logged and return -1.
-            Q_air_in = LHV_fuel + Q_unacc
+            Q_supply = LHV_fuel + Q_unacc
             'efficiency based % of fuel
-            Eff_Firing = (Q_air_in - Q_gas_exit - Q_air_leakage) / Q_air_in
+            Eff_Firing = (Q_supply - Q_gas_exit - Q_air_leakage) / Q_supply
 
             If Eff_Firing < 0 Then
                 AddSqnceLog("Efficiency < 0.", HtrName)

@@ -235,7 +235,7 @@ Public Module modUDF_Psychrom
 
     ''' <summary>
     ''' Wet bulb by bisection in °C, bracketed between the dew point (or -273.15 for dry air) and
-    ''' the dry bulb; Tlo holds the upper bound and TloC the lower. HR_Twb_int rises with the trial
+    ''' the dry bulb; ThiC holds the upper bound and TloC the lower. HR_Twb_int rises with the trial
     ''' wet bulb, so a trial giving too much moisture lowers the upper bound. The loop stops once
     ''' the bracket is under 0.001, e.g. about 15 halvings for a 20 °C bracket.
     ''' </summary>
@@ -244,7 +244,7 @@ Public Module modUDF_Psychrom
 
         If g_bNoLicence Then Return -1
 
-        Dim Tlo As Double = T
+        Dim ThiC As Double = T
         Dim TloC As Double
         If HR > 0 Then
             Dim TdewK As Double = Tdew_HR_int(HR, T, P)
@@ -253,14 +253,14 @@ Public Module modUDF_Psychrom
         Else
             TloC = -gc_TzeroC
         End If
-        Dim TrialTwb As Double = (TloC + Tlo) / 2
-        While Tlo - TloC > 0.001
+        Dim TrialTwb As Double = (TloC + ThiC) / 2
+        While ThiC - TloC > 0.001
             If HR_Twb_int(TrialTwb, T, P) > HR Then
-                Tlo = TrialTwb
+                ThiC = TrialTwb
             Else
                 TloC = TrialTwb
             End If
-            TrialTwb = (Tlo + TloC) / 2
+            TrialTwb = (ThiC + TloC) / 2
         End While
 
         Return TrialTwb + gc_TzeroC
@@ -272,20 +272,20 @@ Public Module modUDF_Psychrom
 
         If g_bNoLicence Then Return -1
 
-        ' pvap actually holds the saturation humidity ratio at the wet bulb, derived from the
-        ' saturation pressure at Twb.
-        Dim pvap As Double = HR_Pvap_int(Pvap_sat_int(Twb), P)
+        ' HRsat_wb is the saturation humidity ratio at the wet bulb, derived from the saturation
+        ' pressure at Twb.
+        Dim HRsat_wb As Double = HR_Pvap_int(Pvap_sat_int(Twb), P)
         Dim Denominator As Double
         Dim numerator As Double
         ' Coefficients switch on whether the wet bulb is at or below 0 °C, i.e. on ice; Denominator
         ' first holds the factor used in the numerator, then is reassigned to the real divisor.
         If Twb <= 0 Then
             Denominator = (2830 - 0.24 * Twb)
-            numerator = (Denominator * pvap - (1.006 * (T - Twb)))
+            numerator = (Denominator * HRsat_wb - (1.006 * (T - Twb)))
             Denominator = (2830 + 1.86 * T - 2.1 * Twb)
         Else
             Denominator = (2501 - 2.326 * Twb)
-            numerator = (Denominator * pvap - (1.006 * (T - Twb)))
+            numerator = (Denominator * HRsat_wb - (1.006 * (T - Twb)))
             Denominator = (2501 + 1.86 * T - 4.186 * Twb)
         End If
 
