@@ -17,7 +17,7 @@ Public Class frmAbout
     ''' licence state. For example, Full during a trial shows "FULL - TRIAL", and a type not listed
     ''' leaves the label empty.
     ''' </summary>
-    Private Sub UserForm_Initialize() Handles Me.Activated
+    Private Sub frmAbout_Activated() Handles Me.Activated
 
         Dim sTitle As String = ""
         Select Case LicenseType

@@ -162,7 +162,7 @@ errH:
         Dim FoundAddress As String = ""
         Dim sHyperLink As String = ""
         Dim iStart As Integer = 0
-        Dim iLen As Integer = 0
+        Dim iEnd As Integer = 0
         Dim res As MsgBoxResult
 
         Dim bNoLinksFound As Boolean = True
@@ -192,13 +192,12 @@ errH:
                         ' Pulls the file name from between brackets. For
                         ' ='C:\[Budget.xlsx]Sheet1'!A1, "[" is at 6 so iStart is 7, "]" is at 18,
                         ' and Mid(s, 7, 11) gives Budget.xlsx. With no "[", iStart is 1 and the
-                        ' whole formula is shown. Note that iLen holds the position of "]", not a
-                        ' length.
+                        ' whole formula is shown.
                         iStart = InStr(1, sHyperLink, "[", vbBinaryCompare) + 1
                         If iStart > 1 Then
-                            iLen = InStr(iStart, sHyperLink, "]", vbBinaryCompare)
-                            If iLen > iStart Then
-                                sHyperLink = Mid(sHyperLink, iStart, iLen - iStart)
+                            iEnd = InStr(iStart, sHyperLink, "]", vbBinaryCompare)
+                            If iEnd > iStart Then
+                                sHyperLink = Mid(sHyperLink, iStart, iEnd - iStart)
                             End If
                         End If
                         ' Show a pop-up with respective links.

@@ -154,14 +154,14 @@ CatchError:
 
     Public Sub ConvertValue()
 
-        Dim nReturn As Double
+        Dim OtherOffset As Double
         Dim CurrentConvFctr As Double ' to SI units
-        Dim ValueOther As Double
-        Dim Zero As Double
+        Dim CurrentOffset As Double
+        Dim OtherConvFctr As Double
 
         Dim rowMatch As Integer
         Dim crntAlias As String
-        Dim OtherAlias As String
+        Dim crntOffsetAlias As String
 
         Dim SrchRng As Microsoft.Office.Interop.Excel.Range
         SrchRng = CType(rngCrntUoMs.Columns(1), Global.Microsoft.Office.Interop.Excel.Range)
@@ -182,30 +182,30 @@ CatchError:
             Exit Sub
         End If
         crntAlias = rngCrntUoMs.Cells(1, 1).Offset(rowMatch - 1, 2).Name.Name
-        ValueOther = CDbl(VLookupSafe(Category, "CurrentUoMs", 4)) ' factor to convert from SI
-        OtherAlias = rngCrntUoMs.Cells(1, 1).Offset(rowMatch - 1, 3).Name.Name
+        CurrentOffset = CDbl(VLookupSafe(Category, "CurrentUoMs", 4)) ' offset of the current unit
+        crntOffsetAlias = rngCrntUoMs.Cells(1, 1).Offset(rowMatch - 1, 3).Name.Name
 
         ' Column 2 of the category table is the multiplier for the other unit and column 3 is its
         ' additive offset. A zero multiplier would make FROM mode divide by zero.
-        Zero = CDbl(VLookupSafe(OtherUoM, CatRange, 2))
-        If Zero = 0 Then
+        OtherConvFctr = CDbl(VLookupSafe(OtherUoM, CatRange, 2))
+        If OtherConvFctr = 0 Then
             MsgBox("Invalid conversion factor.", MsgBoxStyle.Exclamation, "BradaLio UoM")
             Exit Sub
         End If
-        nReturn = CDbl(VLookupSafe(OtherUoM, CatRange, 3))
+        OtherOffset = CDbl(VLookupSafe(OtherUoM, CatRange, 3))
 
         If bTO_wbk Then
-            ' Example with Zero=2, valSrce=10, nReturn=5, ValueOther=1 and CurrentConvFctr=4:
-            ' (20+5-1)/4 gives 6. The FROM branch applied to 6 gives (24+1-5)/2, which is 10, so
-            ' the two directions are inverses.
-            valTrgt = (((Zero * valSrce) + nReturn) - ValueOther) / CurrentConvFctr
+            ' Example with OtherConvFctr=2, valSrce=10, OtherOffset=5, CurrentOffset=1 and
+            ' CurrentConvFctr=4: (20+5-1)/4 gives 6. The FROM branch applied to 6 gives
+            ' (24+1-5)/2, which is 10, so the two directions are inverses.
+            valTrgt = (((OtherConvFctr * valSrce) + OtherOffset) - CurrentOffset) / CurrentConvFctr
             ' The other unit's factors are written into the formula as literals at full precision,
             ' with a "." decimal point as Excel reads them. The workbook factors stay as names, so
             ' the formula follows any later edits to them.
-            strFormula = "=((" & Trim(Str(Zero)) & " * " & rngSrce & " + " & Trim(Str(nReturn)) & ") - " & OtherAlias & ") / " & crntAlias
+            strFormula = "=((" & Trim(Str(OtherConvFctr)) & " * " & rngSrce & " + " & Trim(Str(OtherOffset)) & ") - " & crntOffsetAlias & ") / " & crntAlias
         Else
-            valTrgt = ((CurrentConvFctr * valSrce) + ValueOther - nReturn) / Zero
-            strFormula = "=((" & crntAlias & " * " & rngSrce & " + " & OtherAlias & ") - " & Trim(Str(nReturn)) & ") / " & Trim(Str(Zero))
+            valTrgt = ((CurrentConvFctr * valSrce) + CurrentOffset - OtherOffset) / OtherConvFctr
+            strFormula = "=((" & crntAlias & " * " & rngSrce & " + " & crntOffsetAlias & ") - " & Trim(Str(OtherOffset)) & ") / " & Trim(Str(OtherConvFctr))
         End If
         Me.txtResult.Text = Format(valTrgt, "##0.00")
 
@@ -241,8 +241,8 @@ NextError:
     ' To => Base units
     ' From <= Base units
 
-    ' Tin = (((Zero * Valin) + nReturn) - ValueOther) / CurrentConvFctr
-    ' Valout = ((CurrentConvFctr * Tin) + ValueOther - nReturn) / Zero
+    ' Tin = (((OtherConvFctr * Valin) + OtherOffset) - CurrentOffset) / CurrentConvFctr
+    ' Valout = ((CurrentConvFctr * Tin) + CurrentOffset - OtherOffset) / OtherConvFctr
 
 
     Private Sub lstCategory_SelectedValueChanged(sender As Object, e As EventArgs) Handles lstCategory.SelectedValueChanged

@@ -314,11 +314,11 @@ Public Module modMenuCalls
     Private Sub AddFuelTable(FuelType As modGlobals.enumFuel)
 
         Dim nI As Integer
-        Dim nRepeatN As Integer
+        Dim nLastRow As Integer
         Dim rngMaster As Excel.Range
         Dim nComps As Integer
-        Dim strRow As String
-        Dim strName As String
+        Dim strLHVCell As String
+        Dim strValCol As String
         Dim strTemp As String
         Dim nRow As Integer
 
@@ -352,16 +352,16 @@ Public Module modMenuCalls
             Exit Sub
         End If
 
-        ' nRepeatN equals the offset of each fuel's last table row. The emptiness check below
-        ' covers offsets 0 to nRepeatN across three columns, so these values must stay in step
+        ' nLastRow equals the offset of each fuel's last table row. The emptiness check below
+        ' covers offsets 0 to nLastRow across three columns, so these values must stay in step
         ' with the layout.
         Select Case FuelType
             Case modGlobals.enumFuel.Gas
-                nRepeatN = 42
+                nLastRow = 42
             Case modGlobals.enumFuel.Liq
-                nRepeatN = 20
+                nLastRow = 20
             Case modGlobals.enumFuel.Solid
-                nRepeatN = 22
+                nLastRow = 22
         End Select
 
         ' Type 8 makes Excel return a Range. Cancel returns False instead, which TryCast turns
@@ -369,7 +369,7 @@ Public Module modMenuCalls
         rngMaster = TryCast(Application.InputBox("Select top-left of range:", Default:=Application.ActiveCell.Address, Type:=8), Excel.Range)
         If rngMaster Is Nothing Then Exit Sub
 
-        Dim rng As Excel.Range = Application.Range(rngMaster.Offset(0, 0), rngMaster.Offset(nRepeatN, 2))
+        Dim rng As Excel.Range = Application.Range(rngMaster.Offset(0, 0), rngMaster.Offset(nLastRow, 2))
         ' Selecting the block also makes its top-left cell, rngMaster, the active cell, which is
         ' the cell SetCondFormat offsets from.
         rng.Select()
@@ -590,11 +590,11 @@ Public Module modMenuCalls
         rngMaster.Offset(nI, 1).NumberFormat = "#,##0"
         rngMaster.Offset(nI, 2).Formula = "=uomH"
 
-        ' strName is the absolute R1C1 column of the value cells, and strRow is the absolute
-        ' address of the LHV value. With rngMaster at B5 and a gas table, strName is C3 and strRow
-        ' is R31C3.
-        strName = "C" & Trim(Str(rngMaster.Column + 1))
-        strRow = "R" & Trim(Str(rngMaster.Offset(nI, 0).Row)) & strName
+        ' strValCol is the absolute R1C1 column of the value cells, and strLHVCell is the
+        ' absolute address of the LHV value. With rngMaster at B5 and a gas table, strValCol is C3
+        ' and strLHVCell is R31C3.
+        strValCol = "C" & Trim(Str(rngMaster.Column + 1))
+        strLHVCell = "R" & Trim(Str(rngMaster.Offset(nI, 0).Row)) & strValCol
 
         If FuelType = modGlobals.enumFuel.Gas Then
             ' For gas the box spans offsets 23 to 26 (MolW, Density, HHV, LHV); the other fuels
@@ -668,19 +668,19 @@ Public Module modMenuCalls
 
         ' These strings hold absolute R1C1 references to the fuel composition and end in ", " so
         ' the next argument can follow directly. strRange covers offsets 2 to 21 (gas components),
-        ' strComma covers offsets 1 to 3 (WatsonK, API, S) and strSemiC covers offsets 2 to 4 (C,
-        ' H, S). With rngMaster at B5, strRange is "R7C3:R26C3, ". All three are built for every
-        ' fuel, but each formula uses only the one matching its fuel.
-        Dim strRange As String = "R" & Trim(Str(rngMaster.Row + 2)) & strName & ":" &
-                               "R" & Trim(Str(rngMaster.Row + modUDF_Fuel.NrComps + 2)) & strName & ", "
+        ' strLiqRefs covers offsets 1 to 3 (WatsonK, API, S) and strSolidRefs covers offsets 2 to
+        ' 4 (C, H, S). With rngMaster at B5, strRange is "R7C3:R26C3, ". All three are built for
+        ' every fuel, but each formula uses only the one matching its fuel.
+        Dim strRange As String = "R" & Trim(Str(rngMaster.Row + 2)) & strValCol & ":" &
+                               "R" & Trim(Str(rngMaster.Row + modUDF_Fuel.NrComps + 2)) & strValCol & ", "
 
-        Dim strComma As String = "R" & Trim(Str(rngMaster.Row + 1)) & strName & ", " &
-                "R" & Trim(Str(rngMaster.Row + 2)) & strName & ", " &
-                "R" & Trim(Str(rngMaster.Row + 3)) & strName & ", "
+        Dim strLiqRefs As String = "R" & Trim(Str(rngMaster.Row + 1)) & strValCol & ", " &
+                "R" & Trim(Str(rngMaster.Row + 2)) & strValCol & ", " &
+                "R" & Trim(Str(rngMaster.Row + 3)) & strValCol & ", "
 
-        Dim strSemiC As String = "R" & Trim(Str(rngMaster.Row + 2)) & strName & ", " &
-                "R" & Trim(Str(rngMaster.Row + 3)) & strName & ", " &
-                "R" & Trim(Str(rngMaster.Row + 4)) & strName & ", "
+        Dim strSolidRefs As String = "R" & Trim(Str(rngMaster.Row + 2)) & strValCol & ", " &
+                "R" & Trim(Str(rngMaster.Row + 3)) & strValCol & ", " &
+                "R" & Trim(Str(rngMaster.Row + 4)) & strValCol & ", "
 
         nI += 1
         With rngMaster.Offset(nI, 0)
@@ -692,9 +692,9 @@ Public Module modMenuCalls
             ' the composition references placed between them.
             strTemp = "=GasFuel_SpecAir(R[-2]C[0], " & strRange & "R[-1]C[0])"
         ElseIf FuelType = modGlobals.enumFuel.Liq Then
-            strTemp = "=LiqFuel_SpecAir(R[-2]C[0], " & strComma & "R[-1]C[0])"
+            strTemp = "=LiqFuel_SpecAir(R[-2]C[0], " & strLiqRefs & "R[-1]C[0])"
         ElseIf FuelType = modGlobals.enumFuel.Solid Then
-            strTemp = "=SolidFuel_SpecAir(R[-2]C[0], " & strSemiC & "R[-1]C[0])"
+            strTemp = "=SolidFuel_SpecAir(R[-2]C[0], " & strSolidRefs & "R[-1]C[0])"
         End If
         rngMaster.Offset(nI, 1).FormulaR1C1 = strTemp
         rngMaster.Offset(nI, 1).NumberFormat = "0.00"
@@ -709,9 +709,9 @@ Public Module modMenuCalls
             ' From the Excess_O2 row, R[-6] is the Heater Name value and R[-2] the Stack_O2 value.
             strTemp = "=GasFuel_ExcessO2(R[-6]C[0], " & strRange & "R[-2]C[0])"
         ElseIf FuelType = modGlobals.enumFuel.Liq Then
-            strTemp = "=LiqFuel_ExcessO2(R[-6]C[0], " & strComma & "R[-2]C[0])"
+            strTemp = "=LiqFuel_ExcessO2(R[-6]C[0], " & strLiqRefs & "R[-2]C[0])"
         ElseIf FuelType = modGlobals.enumFuel.Solid Then
-            strTemp = "=SolidFuel_ExcessO2(R[-6]C[0], " & strSemiC & "R[-2]C[0])"
+            strTemp = "=SolidFuel_ExcessO2(R[-6]C[0], " & strSolidRefs & "R[-2]C[0])"
         End If
         rngMaster.Offset(nI, 1).FormulaR1C1 = strTemp
         rngMaster.Offset(nI, 1).NumberFormat = "0.0%"
@@ -736,9 +736,9 @@ Public Module modMenuCalls
         If FuelType = modGlobals.enumFuel.Gas Then
             strTemp = "=GasFuel_SpecExhst(R[-5]C[0], " & strRange & "R[-4]C[0])"
         ElseIf FuelType = modGlobals.enumFuel.Liq Then
-            strTemp = "=LiqFuel_SpecExhst(R[-5]C[0], " & strComma & "R[-4]C[0])"
+            strTemp = "=LiqFuel_SpecExhst(R[-5]C[0], " & strLiqRefs & "R[-4]C[0])"
         ElseIf FuelType = modGlobals.enumFuel.Solid Then
-            strTemp = "=SolidFuel_SpecExhst(R[-5]C[0], " & strSemiC & "R[-4]C[0])"
+            strTemp = "=SolidFuel_SpecExhst(R[-5]C[0], " & strSolidRefs & "R[-4]C[0])"
         End If
         ' Setting FormulaArray on the five-cell block creates one array formula, and its R1C1
         ' offsets count from the block's first cell. R[-5] and R[-4] therefore reach Stack_T and
@@ -757,8 +757,8 @@ Public Module modMenuCalls
 
         ' From the Therm. Effic. row (offset 42 for gas), R[-14] is Heater Name, R[-13] Draft
         ' Type, R[-12] Air_T, R[-11] Stack_T and R[-9] Spec.Air. R[-6] to R[-2] are the five
-        ' flue-gas values, and strRow supplies the LHV by absolute address.
-        strTemp = "=FiringEffic(R[-14]C[0]," & strRow & ",R[-12]C[0],R[-9]C[0],R[-6]C[0],R[-5]C[0],R[-4]C[0],R[-3]C[0],R[-2]C[0],R[-11]C[0],R[-13]C[0])"
+        ' flue-gas values, and strLHVCell supplies the LHV by absolute address.
+        strTemp = "=FiringEffic(R[-14]C[0]," & strLHVCell & ",R[-12]C[0],R[-9]C[0],R[-6]C[0],R[-5]C[0],R[-4]C[0],R[-3]C[0],R[-2]C[0],R[-11]C[0],R[-13]C[0])"
         rngMaster.Offset(nI, 1).FormulaR1C1 = strTemp
         rngMaster.Offset(nI, 1).NumberFormat = "0.0%"
         Application.Range(rngMaster.Offset(nI, 0), rngMaster.Offset(nI, 1)).BorderAround(, Excel.XlBorderWeight.xlThin, , vbBlack)
@@ -1202,9 +1202,9 @@ Public Module modMenuCalls
             rngTreated.Font.Color = vbBlack
             rngTreated.HorizontalAlignment = XlHAlign.xlHAlignLeft
 
-            Dim rngDataTypes As Excel.Range = .Range("B1:B11")
-            rngDataTypes.Interior.Color = vbLiteGrey
-            rngDataTypes.HorizontalAlignment = XlHAlign.xlHAlignRight
+            Dim rngTagFields As Excel.Range = .Range("B1:B11")
+            rngTagFields.Interior.Color = vbLiteGrey
+            rngTagFields.HorizontalAlignment = XlHAlign.xlHAlignRight
 
             ' Rows 1 to 11 describe one tag: labels in column B, settings typed in column C, and
             ' derived or unit text in column D.

@@ -75,11 +75,11 @@ Module modProtect
                     Exit Sub
                 Else
                     With Application.ActiveCell
-                        Dim dblRes As MsgBoxResult = MsgBoxResult.Yes
+                        Dim msgRes As MsgBoxResult = MsgBoxResult.Yes
                         ' A non-empty cell needs a Yes before it is overwritten. An empty cell is
                         ' written without asking.
-                        If Len(.Text) > 0 Then dblRes = MsgBox("Cell not empty. Paste anyway?", vbYesNo + vbQuestion, "BradaLio Admin")
-                        If dblRes = MsgBoxResult.Yes Then .Value2 = strSN
+                        If Len(.Text) > 0 Then msgRes = MsgBox("Cell not empty. Paste anyway?", vbYesNo + vbQuestion, "BradaLio Admin")
+                        If msgRes = MsgBoxResult.Yes Then .Value2 = strSN
                     End With
                 End If
             End If
