@@ -280,8 +280,8 @@ errH:
             SetMasterProtection(True)
             ' The rest
             SetOtherProtection(True)
-            ' Master sheets are protected before the rest. The caption is restored so the next
-            ' click asks for the password again.
+            ' Master sheets are unprotected and very hidden before the rest are protected. The
+            ' caption is restored so the next click asks for the password again.
             btnProtect.Text = "Unlock sheets..."
 
         End If

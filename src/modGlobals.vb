@@ -47,8 +47,9 @@ Module modGlobals
     '======== FORMS ========
     Public myCalcLog As frmCalcLog 'This is instantiated once to show the calculations log.
     ''' <summary>
-    ''' Both forms live for the add-in's lifetime. myCalcLog must exist before any log call made
-    ''' while bShowLog is True, since AddErrorLog and AddSqnceLog use it without a check.
+    ''' myCalcLog lives for the add-in's lifetime; myOptions is made anew each time Options opens.
+    ''' myCalcLog must exist before any log call made while bShowLog is True, since AddErrorLog
+    ''' and AddSqnceLog use it without a check.
     ''' </summary>
     Public myOptions As frmCalcOptions 'This is used to set user options.
 
@@ -63,8 +64,8 @@ Module modGlobals
     End Enum
 
     ''' <summary>
-    ''' modCreateXLS and modGnrl also hard-code the same sheet name, so a rename must change all
-    ''' three places.
+    ''' The code that reads the sheet hard-codes the same name, so a rename must change it there
+    ''' too.
     ''' </summary>
     Public Const c_shtSettings As String = "shtBradaLio" 'The name of the hidden sheet where all user settings are stored.
     ''' <summary>
@@ -72,8 +73,8 @@ Module modGlobals
     ''' </summary>
     Public bShowLog As Boolean = False 'When checked, all calculations that contain errors are displayed in log.
     Public bClearLog As Boolean = True 'When checked, log is emptied on executing a calculation. Otherwise it keeps adding lines.
-    Public bVBA_alert As Boolean = True 'When checked, errors during calculations are stored in the log. Otherwise returned for the menu to display msg box.
-    Public bVertLayout As Boolean = True 'Used in the transfer of steam data from the calc log as text.
+    Public bVBA_alert As Boolean = True 'When checked, closing a workbook warns if its VBA project is not protected.
+    Public bVertLayout As Boolean = True 'Vertical (True) or horizontal (False) layout of the unit-op tables that frmSetupRng sets up.
     Public bShowHelp As Boolean = False 'Used to decide on displaying help notes on worksheets.
     Public bShowHeadings As Boolean = True 'Used to decide on displaying table headings on worksheets.
     Public bCondFrmt As Boolean = True 'Used to decide on whether conditional formatting is applied to selected tables

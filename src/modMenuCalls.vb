@@ -377,7 +377,7 @@ Public Module modMenuCalls
         ' CountA counts every non-blank cell in the three-column block. Any count above zero asks
         ' first, and answering Yes writes straight over the existing contents.
         Select Case Application.WorksheetFunction.CountA(rng)
-            Case 0 '...nothing selected, carry on...
+            Case 0 '...selected range is empty, carry on...
 
             Case Else 'selected range is not empty
                 'Attempt to overwrite?
@@ -1179,10 +1179,10 @@ Public Module modMenuCalls
             '-----
 
             Dim rngLabels As Excel.Range = .Range("A1:A11")
-            ' Colours are applied in layers. A1:E13 is made grey first, then labels and headings
-            ' dark blue, then C1:D13 light blue, and then D1:D11 grey again, so only column C
-            ' stays an input in rows 1 to 11. B12 is recoloured last so the interval cell reads as
-            ' an input inside the heading row.
+            ' Colours are applied in layers. A1:E13 is made grey first, then labels dark blue, then
+            ' C1:D13 light blue, then the row-12 headings dark blue, and then D1:D11 grey again, so
+            ' only column C stays an input in rows 1 to 11. B12 is recoloured last so the interval
+            ' cell reads as an input inside the heading row.
             rngLabels.Interior.Color = vbDarkBlue
             rngLabels.Font.Color = vbWhite
             rngLabels.Font.Bold = True

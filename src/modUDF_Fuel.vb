@@ -665,7 +665,7 @@ ModErr:
 
             'Q data source Table 12.1 Perry 7th Ed
             Q_gas_exit = fCO2 * specCO2 + fH2O * specH2O + fN2 * specN2 + fO2 * specO2 + fSO2 * specSO2
-            'fuel corrected for ambient temp (1.1x)
+            'air sensible heat above Tdatum (x 1.1)
             Q_unacc = specAirIN * (T_air_in - Tdatum) * 1.1
             ' DraftType 1 charges 2.5 percent of LHV as leakage loss; every other value charges
             ' 1.5 percent.

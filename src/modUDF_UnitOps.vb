@@ -20,7 +20,7 @@ Public Module modUDF_UnitOps
     ' F_wtr = F_in * (H_i - H_f) / (H_f - H_wtr)
     <ExcelFunction(IsHidden:=True)>
     Public Function Desup_F_out_int(ByVal Name As String, F_in As Double, P_in As Double, H_in As Double, P_out As Double, T_out As Double, H_wtr As Double, H_out As Double) As Double(,)
-        'F_out - flow rate and fraction of water added (sum fractions = 1)  
+        'F_out - outlet flow rate and flow of water added
         Dim F_wtr As Double, aOut_int(1, 0) As Double
         ' Both rows start at -1, the value every early exit and the error handler hand back, so a
         ' caller can tell failure from a computed flow; on success row 0 becomes the outlet steam
@@ -97,7 +97,7 @@ L1:
     ''' </summary>
     <ExcelFunction(IsHidden:=True)>
     Public Function Desup_F_in_int(ByVal Name As String, P_in As Double, H_in As Double, F_out As Double, P_out As Double, T_out As Double, H_wtr As Double, H_out As Double) As Double(,)
-        'Desuperheated outlet flow rate and fraction of water added (sum fractions = 1)
+        'Inlet steam flow rate and flow of water added
         Dim F_wtr As Double, aOut_int(1, 0) As Double
         aOut_int(0, 0) = -1
         aOut_int(1, 0) = -1
@@ -891,7 +891,7 @@ L0:
         AddSqnceLog("Header OK.", Name)
         Return aOut_int
 L1:
-        Err.Clear() 'should not get here if all possible errors are taken care of 
+        Err.Clear()
         On Error GoTo 0
         Return aOut_int
     End Function
@@ -988,7 +988,6 @@ L1:
                 GoTo L0
             End If
         End If
-        'If no flash steam, H_a = 0
         F_liq = F_in * (1 - XPH_int(P_hdr, H_gen))
         ' The liquid in the inlet at header pressure is computed first; if the remaining vapour
         ' covers F_out, the surplus vapour is X_in and no make-up is computed.
@@ -1038,7 +1037,7 @@ L0:
         AddSqnceLog("Header OK.", Name)
         Return aOut_int
 L2:
-        Err.Clear() 'should not get here if all possible errors are taken care of 
+        Err.Clear()
         On Error GoTo 0
         Return aOut_int
     End Function
@@ -1106,7 +1105,6 @@ L0:
                 ' place.
                 PwrSaved = PwrAbs * PFcrit * (1 / PF1 - 1 / Math.Min(PFcrit, PF2))
             End If
-            'if PFcrit = 1 and PF2 = 1, no saving will occur
             EnergySaved = PwrSaved * Pwr_price
             ' PeakDmnd2 holds the peak demand scaled by PF1/PF2, the demand after correction, and
             ' the saving counted below is PeakDmnd1 − PeakDmnd2; a peak of 500 going from 0.8 to

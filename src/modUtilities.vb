@@ -19,7 +19,7 @@ Public Module modUtilities
 
         Return 1
 
-L0:     ' the initialization sheet "shtBradaLio" does not exist
+L0:     ' clearing the calc log failed
         MsgBox("This workbook has no BradaLio Settings sheet, yet.", MsgBoxStyle.Exclamation)
         Return 0
 
@@ -68,7 +68,8 @@ L0:     ' the initialization sheet "shtBradaLio" does not exist
 
         SetMasterProtection(True)
         SetOtherProtection(True)
-        ' Runs only when the open handler read a true rngVBAalert.
+        ' Runs while bVBA_alert is True: its default, the workbook's rngVBAalert, or the
+        ' Options setting.
         If bVBA_alert Then CheckVBA_locked()
         clsRibbon.myRibbonUI.Invalidate()
 
