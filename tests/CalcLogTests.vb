@@ -1,4 +1,4 @@
-''' <summary>Job 7: the calc log.</summary>
+''' <summary>The calc log.</summary>
 Public Class CalcLogTests
 
     <Fact>

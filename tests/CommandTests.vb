@@ -1,4 +1,4 @@
-''' <summary>Jobs 5 and 10-14: Check workbook, Convert UoM, Trends table, Help, About, Website.</summary>
+''' <summary>The ribbon commands Check workbook, Convert UoM, Trends table, Help, About, Website.</summary>
 Public Class CommandTests
 
     <Fact>

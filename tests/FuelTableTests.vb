@@ -1,6 +1,6 @@
 Imports Excel = Microsoft.Office.Interop.Excel
 
-''' <summary>Job 9: fuel tables below the picked cell. Expected R1C1 offsets follow the row layout
+''' <summary>Fuel tables below the picked cell. Expected R1C1 offsets follow the row layout
 ''' documented in AddFuelTable (e.g. gas: fractions at offsets 2-21, MolW at 23, LHV at 26,
 ''' Stack_T/Stack_O2 at 31/32, flue gas at 36-40, Therm. Effic. at 42).</summary>
 Public Class FuelTableTests

@@ -1,4 +1,4 @@
-''' <summary>Job 17: fuel and combustion on the module's own worked examples (pure methane, API 30 oil).</summary>
+''' <summary>Fuel and combustion on the module's own worked examples (pure methane, API 30 oil).</summary>
 Public Class FuelTests
 
     Private Shared Function R(n As String, ParamArray a() As Object) As Object

@@ -1,6 +1,6 @@
 Imports Excel = Microsoft.Office.Interop.Excel
 
-''' <summary>Job 6: Tools + Options (frmCalcOptions).</summary>
+''' <summary>Tools + Options (frmCalcOptions).</summary>
 Public Class OptionsTests
 
     ''' <summary>A user's click on a check box: it toggles, then raises Click.</summary>

@@ -1,4 +1,4 @@
-''' <summary>Job 16: moist-air states (°C and Pa in, K out) against ASHRAE Fundamentals (Hyland–Wexler).</summary>
+''' <summary>Moist-air states (°C and Pa in, K out) against ASHRAE Fundamentals (Hyland–Wexler).</summary>
 Public Class PsychromTests
 
     Private Shared Function F(n As String, ParamArray a() As Object) As Double

@@ -1,6 +1,6 @@
 Imports ExcelDna.Integration
 
-''' <summary>Jobs 1 and 2: the add-in's start under the stand-ins, and its ribbon.</summary>
+''' <summary>The add-in's start under the stand-ins, and its ribbon.</summary>
 Public Class StartTests
 
     <Fact>

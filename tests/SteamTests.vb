@@ -1,4 +1,4 @@
-''' <summary>Job 15: steam/water properties (IAPWS-IF97 verification tables) and the turbine/compressor path on them.</summary>
+''' <summary>Steam/water properties (IAPWS-IF97 verification tables) and the turbine/compressor path on them.</summary>
 Public Class SteamTests
 
     Private Shared Function F(n As String, ParamArray a() As Object) As Double

@@ -1,4 +1,4 @@
-''' <summary>Job 4: opening a template (save dialog, the template's bytes, workbook opened, Auto_Open run).</summary>
+''' <summary>Opening a template (save dialog, the template's bytes, workbook opened, Auto_Open run).</summary>
 Public Class TemplateTests
 
     ''' <summary>What the user does in Mono's "Save As" dialog: note the suggested name, type a path, press a button.</summary>

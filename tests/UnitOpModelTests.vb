@@ -1,4 +1,4 @@
-''' <summary>Job 8: unit-op models through frmSetupRng.</summary>
+''' <summary>Unit-op models through frmSetupRng.</summary>
 Public Class UnitOpModelTests
 
     <Fact>

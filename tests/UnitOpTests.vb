@@ -1,4 +1,4 @@
-''' <summary>Job 18: unit-op balances on hand-checkable cases, and each op's error row in the calc log.</summary>
+''' <summary>Unit-op balances on hand-checkable cases, and each op's error row in the calc log.</summary>
 Public Class UnitOpTests
 
     Private Shared Function Res(n As String, ParamArray x() As Object) As Double()

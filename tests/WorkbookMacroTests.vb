@@ -1,6 +1,6 @@
 Imports Excel = Microsoft.Office.Interop.Excel
 
-''' <summary>Job 19: the workbook macros; job 3: the workbook events.</summary>
+''' <summary>The workbook macros and the workbook events.</summary>
 Public Class WorkbookMacroTests
 
     Private Shared Function Run(strMacro As String, ParamArray answers() As Object) As List(Of String)
